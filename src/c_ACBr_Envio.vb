@@ -1,0 +1,137 @@
+''' <summary>
+''' Sends a whole XML document through the ACBr SOAP client. After the call, read the outcome from
+''' VarSoapRet, VarCodErro and VarDescErro.
+''' </summary>
+Public Class c_ACBr_Envio
+
+    Private _varXmlDoc As String
+    Private _varSoapRet As String
+    Private _varCodErro As Integer
+    Private _varDescErro As String
+
+    Public Property VarXmlDoc() As String
+        Get
+            Return _varXmlDoc
+        End Get
+        Set(value As String)
+            _varXmlDoc = value
+        End Set
+    End Property
+
+    Public ReadOnly Property VarSoapRet() As String
+        Get
+            Return _varSoapRet
+        End Get
+    End Property
+
+    Public ReadOnly Property VarCodErro() As Integer
+        Get
+            Return _varCodErro
+        End Get
+    End Property
+
+    Public ReadOnly Property VarDescErro() As String
+        Get
+            Return _varDescErro
+        End Get
+    End Property
+
+
+    Public Function EnviaNotaXml() As Boolean
+        If EnviarRequisicao() = True Then
+            Return True
+        End If
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Any exception that escapes ExecutaWS ends here as False, with VarCodErro and VarDescErro
+    ''' left as they were. Examples are a malformed VarXmlDoc or a failing Open.
+    ''' </summary>
+    Private Function EnviarRequisicao() As Boolean
+        Try
+
+            ''--envia requisição
+
+            If ExecutaWS() = False Then
+                Return False
+            End If
+
+        Catch ex As Exception
+            Return False
+        End Try
+        Return True
+    End Function
+
+    Public Function ExecutaWS() As Boolean
+        Dim varXmlDocument As New Xml.XmlDocument
+        varXmlDocument.XmlResolver = Nothing
+        ' A parse error here throws before any attempt is made, so VarXmlDoc must be well-formed
+        ' XML.
+        varXmlDocument.LoadXml(_varXmlDoc)
+        c_ExecutaWS.GeraLogWS("Leu XML")
+
+        Dim rootNode As Xml.XmlNode = varXmlDocument
+
+        ''-- loop para verificar se ha algum erro de comunicação
+        For v_count = 1 To 3
+
+            ' This runs on each of the three attempts. Each failed attempt also waits 500 ms
+            ' afterwards, so three failures sleep at least 3 × 750 = 2250 ms.
+            AFuncoes.TempoMilisec(250, True) ''--espera um pouco
+
+            Dim servicoACBr As New CalsaRex.CalsaRexSoapClient
+
+            servicoACBr.Open()
+
+            c_ExecutaWS.GeraLogWS("T.O. : " & v_count)
+
+            Try
+                Dim varSoapResult As Xml.XmlNode
+
+                ' The whole loaded document node is sent, not a key read from it.
+                varSoapResult = servicoACBr.EnviaDocXMLPNACBr(rootNode)
+
+                ' Rebuilds the reply root as "<name>inner</name>", which drops its attributes. An
+                ' empty "retorno" reply becomes exactly "<retorno></retorno>".
+                _varSoapRet = "<" & varSoapResult.Name & ">" & varSoapResult.InnerXml & "</" & varSoapResult.Name & ">"
+
+                If _varSoapRet = "" Or _varSoapRet = "<retorno></retorno>" Then ' '--erro de comunicação com ACBR
+                    c_ExecutaWS.GeraLogWS("Retorno AC : 'v'")
+                    AFuncoes.TempoMilisec(500, True)
+                    Continue For
+                Else
+
+                    c_ExecutaWS.GeraLogWS("Retorno : " & Mid(_varSoapRet, 1, 50))
+
+                    Return True ''--sai da função
+                End If
+
+            Catch ex As Exception ''--erro de comunicação no envio
+                ' Logs only the first 50 characters of the message, then moves on to the next
+                ' attempt.
+                c_ExecutaWS.GeraLogWS("Err AC : " & Mid(ex.Message, 1, 50))
+                Exit Try
+            End Try
+
+            Try
+                servicoACBr.Abort()
+                servicoACBr.Close()
+                servicoACBr = Nothing
+            Catch ex As Exception
+
+            End Try
+            AFuncoes.TempoMilisec(500, True) ''--espera um pouco
+
+        Next
+
+        c_ExecutaWS.GeraLogWS("comunicação AC")
+        ' 999 is set only after every attempt fails, and a success never resets it.
+        _varCodErro = 999
+        _varDescErro = "comunicação AC"
+        Return False
+
+
+    End Function
+
+End Class

@@ -1,0 +1,128 @@
+Imports System.Net
+Imports System.Text
+Imports System.Xml
+Imports System.IO
+
+
+''' <summary>
+''' Sends a document by posting VarXmlDoc to EnviaDocXML in a single attempt, with no retry.
+''' </summary>
+Public Class c_Fazenda_Envio
+
+    Private _varXmlDoc As String
+    Private _varSoapRet As String
+    Private _varCodErro As Integer
+    Private _varDescErro As String
+    Public Property VarXmlDoc() As String
+        Get
+            Return _varXmlDoc
+        End Get
+        Set(value As String)
+            _varXmlDoc = value
+        End Set
+    End Property
+
+    Public ReadOnly Property VarSoapRet() As String
+        Get
+            Return _varSoapRet
+        End Get
+    End Property
+
+    Public ReadOnly Property VarCodErro() As Integer
+        Get
+            Return _varCodErro
+        End Get
+    End Property
+
+    Public ReadOnly Property VarDescErro() As String
+        Get
+            Return _varDescErro
+        End Get
+    End Property
+
+
+    Public Function EnviaNotaXml() As Boolean
+        If EnviarRequisicao() = True Then
+            Return True
+        End If
+        Return False
+    End Function
+
+    Private Function EnviarRequisicao() As Boolean
+        Try
+
+            ''--envia requisição
+            If ExecutaWS() = False Then
+                Return False
+            End If
+
+        Catch ex As Exception
+            ' The "E.R." tag tells this catch apart from the "W.S." one inside ExecutaWS. The
+            ' message is cut to 50 characters.
+            c_ExecutaWS.GeraLogWS("Err BH (E.R.) : " & Mid(ex.Message, 1, 50))
+            Return False
+        End Try
+        Return True
+    End Function
+
+    Public Function ExecutaWS() As Boolean
+        Try
+
+            Dim request As HttpWebRequest = CreateWebRequest()
+            Dim SoapEnvelopeXml As New XmlDocument()
+            ' VarXmlDoc is inserted as child markup of varXML, not as escaped text, so it must be
+            ' a well-formed fragment. Otherwise LoadXml throws and the call fails with 999 before
+            ' any request goes out.
+            SoapEnvelopeXml.LoadXml("<?xml version=""1.0"" encoding=""utf-8""?>" & vbCrLf &
+                "                <soap:Envelope xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema"" xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/"">" & vbCrLf &
+                "                  <soap:Body>" & vbCrLf &
+                "                    <EnviaDocXML  xmlns=""http://tempuri.org/""><varXML>" + _varXmlDoc & "</varXML></EnviaDocXML>" & vbCrLf &
+                "                  </soap:Body>" & vbCrLf &
+                "                </soap:Envelope>")
+
+            Using reqStream As Stream = request.GetRequestStream()
+                ' Save writes the document in the encoding named by its utf-8 declaration,
+                ' matching the Content-Type header.
+                SoapEnvelopeXml.Save(reqStream)
+            End Using
+
+            ''--chama webservice
+            Using response As WebResponse = request.GetResponse()
+                ' GetResponse throws on non-success statuses, so this is reached only on success.
+                ' VarSoapRet then holds the whole response envelope.
+                Using rd As StreamReader = New StreamReader(response.GetResponseStream())
+
+                    Dim soapResult As String = rd.ReadToEnd()
+
+                    _varSoapRet = soapResult
+
+                End Using
+            End Using
+        Catch ex As Exception
+
+            ' 999 marks any failure, and a later success does not reset it. VarDescErro keeps the
+            ' full message and stack trace, while the log keeps only the first 50 characters of
+            ' the message.
+            _varCodErro = 999
+            _varDescErro = ex.Message + ex.StackTrace
+            c_ExecutaWS.GeraLogWS("Err BH (W.S.) : " & Mid(ex.Message, 1, 50))
+            Return False
+        End Try
+
+        Return True
+
+    End Function
+
+    Public Function CreateWebRequest() As HttpWebRequest
+        Dim varRequest As HttpWebRequest = DirectCast(WebRequest.Create("http://nfe.servidor.example/WSRecebeXML.asmx?op=EnviaDocXML"), HttpWebRequest)
+
+
+        varRequest.Headers.Add("SOAP:Action")
+        varRequest.ContentType = "text/xml;charset=""utf-8"""
+        varRequest.Accept = "text/xml"
+        varRequest.Method = "POST"
+        Return varRequest
+    End Function
+
+
+End Class
