@@ -43,7 +43,7 @@ Public Module Af_PDF
         Dim options As XPdfFontOptions = New XPdfFontOptions(PdfSharp.Pdf.PdfFontEncoding.WinAnsi, PdfSharp.Pdf.PdfFontEmbedding.Always)
         ' Embedding Always stores the font in the file so the text shows where Arial isn't
         ' installed; WinAnsi limits the text to Windows-1252 characters.
-        Dim font As XFont = New XFont("Arial", 16, XFontStyle.Regular, options)
+        Dim font As XFont = New XFont("Arial", 16, XFontStyleEx.Regular, options)
 
         Dim width As Integer = 200
         'altera a cor do contorno
