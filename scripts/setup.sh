@@ -3,7 +3,7 @@
 # local certificate authority of the https service stand-in.
 set -e
 cd "$(dirname "$0")/.."
-pkgs="mono-complete xvfb xauth mariadb-server xdg-utils python3-pyftpdlib libgdiplus ca-certificates-mono gcc openssl"
+pkgs="mono-complete xvfb xauth xclip mariadb-server xdg-utils python3-pyftpdlib libgdiplus ca-certificates-mono gcc openssl"
 missing=$(for p in $pkgs; do dpkg -s "$p" >/dev/null 2>&1 || echo "$p"; done)
 if [ -n "$missing" ]; then
   apt-get update -qq

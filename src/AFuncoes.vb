@@ -111,7 +111,7 @@ Partial Module AFuncoes
 		Try
 			Dim pStart As New System.Diagnostics.ProcessStartInfo
 			pStart.FileName = "C:\VeltaTia\P.Auxiliares\SumatraPDF\PDFView.exe"
-			pStart.Arguments = " " & varArqNew & " " & """" & varImpressora & """"
+			pStart.Arguments = " """ & varArqNew & """ """ & varImpressora & """"
 			pStart.WindowStyle = ProcessWindowStyle.Hidden
 			Dim p As System.Diagnostics.Process = System.Diagnostics.Process.Start(pStart)
 			Application.DoEvents()

@@ -14,11 +14,17 @@
  *      Mono's /etc/mono/config has <dllmap dll="i:kernel32.dll"> with no target, so
  *      "kernel32.dll" resolves to the process itself, where these preloaded symbols are.
  *
+ * Calls covered: what `nm -D --undefined-only` shows mono, libmono-native.so and libgdiplus.so
+ * import (open fopen stat lstat access mkdir rmdir unlink rename link symlink readlink opendir
+ * realpath chmod utime utimes chdir statfs statvfs), plus their 64-bit, *at, __open_2, __xstat
+ * and statx relatives for the libraries these load.
+ *
  * Build: gcc -shared -fPIC -O2 -o out/winhost.so stubs/win32/winhost.c -ldl
  * Use:   LD_PRELOAD=out/winhost.so mono ZendaRia.exe
  */
 #define _GNU_SOURCE
 #undef _FORTIFY_SOURCE
+#define __nonnull(params)   /* a NULL path must reach libc (EFAULT), not be assumed away */
 #include <dlfcn.h>
 #include <errno.h>
 #include <fcntl.h>
@@ -44,7 +50,7 @@ static const char *find_drive(const char *p)
 {
     const char *d = NULL;
     for (const char *c = strchr(p, ':'); c; c = strchr(c + 1, ':')) {
-        if (c == p || !isalpha((unsigned char)c[-1]) || (c[1] != '\\' && c[1] != '/'))
+        if (c == p || !((c[-1] | 0x20) >= 'a' && (c[-1] | 0x20) <= 'z') || (c[1] != '\\' && c[1] != '/'))
             continue;
         if (c - 1 == p || c[-2] == '/' || c[-2] == '\\')
             d = c - 1;
@@ -352,16 +358,15 @@ int WritePrivateProfileStringA(const char *sec, const char *key, const char *val
     char *head_end, *tail;
     char *ins = NULL;
     int r;
-    if (ka) {                                      /* replace (or delete) the key's line */
+    if (ka && value) {                             /* replace the value, the key keeps its spelling */
+        head_end = (char *)val;
+        tail = (char *)vale;
+        r = asprintf(&ins, "%s", value);
+    } else if (ka) {                               /* NULL value: delete the key's line */
         head_end = ka;
-        tail = ke;
-        if (value)
-            r = asprintf(&ins, "%s=%s", key, value);
-        else {
-            r = asprintf(&ins, "%s", "");
-            tail = *ke == '\r' ? ke + 1 : ke;
-            if (*tail == '\n') tail++;
-        }
+        tail = *ke == '\r' ? ke + 1 : ke;
+        if (*tail == '\n') tail++;
+        r = asprintf(&ins, "%s", "");
     } else if (!value) {
         free(s);
         return 1;                                  /* nothing to delete */
