@@ -380,7 +380,7 @@ Partial Module AFuncoes
 
 		picStart = txt.SelectionStart
 
-		For I = 1 To Len(txt.Text)
+		For I = Len(txt.Text) To 1 Step -1
 			strChar = Mid(txt.Text, I, 1)
 			If InStr(varLimitesMoeda, strChar) = 0 Then
 				txt.Text = txt.Text.Replace(strChar, "")

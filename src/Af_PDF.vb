@@ -57,6 +57,7 @@ Public Module Af_PDF
 
 
         'clona uma nova página de referência para criar a segunda página
+        xgr.Dispose()
         pdf.AddPage(CType(pdf.Pages(0).Clone(), PdfPage))
         ' AddPage appends the copy after the existing page, so index 1 is the new page.
         pagina = pdf.Pages(1)

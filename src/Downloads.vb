@@ -67,6 +67,8 @@ Module Downloads
                 End Try
                 Exit For
             Next
+            ' The cancelled client raises its completion event too, which sets the flag.
+            Exit Function
         Else 'foi baixado
             Dim flinfo As New IO.FileInfo(varArquivoDestino)
             Dim varLen As Long = flinfo.Length

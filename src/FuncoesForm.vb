@@ -41,7 +41,7 @@ Module FuncoesForm
                 If IsNothing(wGridView.DataSource) Then
                     wGridView.Rows.Clear()
                 Else
-                    wGridView.DataSource = DBNull.Value
+                    wGridView.DataSource = Nothing
                     wGridView.Refresh()
                 End If
             End If
@@ -97,7 +97,7 @@ Module FuncoesForm
                             Continue For
                         End Try
                     Else
-                        varDg.DataSource = DBNull.Value
+                        varDg.DataSource = Nothing
                         varDg.Refresh()
                     End If
                 End If
@@ -150,7 +150,7 @@ Module FuncoesForm
                 If IsNothing(varDg.DataSource) Then
                     varDg.Rows.Clear()
                 Else
-                    varDg.DataSource = DBNull.Value
+                    varDg.DataSource = Nothing
                     varDg.Refresh()
                 End If
             End If
@@ -207,7 +207,7 @@ Module FuncoesForm
                 If IsNothing(varDg.DataSource) Then
                     varDg.Rows.Clear()
                 Else
-                    varDg.DataSource = DBNull.Value
+                    varDg.DataSource = Nothing
                     varDg.Refresh()
                 End If
             End If

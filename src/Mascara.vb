@@ -75,19 +75,19 @@ Imports System.Text.RegularExpressions
         Next
 
         'P são os pesos que serão aplicado em cada algarismo do CNPJ;
-        ArrayP(0) = 6
-        ArrayP(1) = 5
-        ArrayP(2) = 4
-        ArrayP(3) = 3
-        ArrayP(4) = 2
-        ArrayP(5) = 9
-        ArrayP(6) = 8
-        ArrayP(7) = 7
-        ArrayP(8) = 6
-        ArrayP(9) = 5
-        ArrayP(10) = 4
-        ArrayP(11) = 3
-        ArrayP(12) = 2
+        ArrayP(0) = 5
+        ArrayP(1) = 4
+        ArrayP(2) = 3
+        ArrayP(3) = 2
+        ArrayP(4) = 9
+        ArrayP(5) = 8
+        ArrayP(6) = 7
+        ArrayP(7) = 6
+        ArrayP(8) = 5
+        ArrayP(9) = 4
+        ArrayP(10) = 3
+        ArrayP(11) = 2
+        ArrayP(12) = 0
 
         'Calculo dos dois dígitos verificadores
 
@@ -113,19 +113,19 @@ Imports System.Text.RegularExpressions
         'Calculo do segundo dígito verificador
         'P são os pesos que serão aplicado em cada algarismo do CNPJ incluindo o primeiro dígito verficador;
 
-        ArrayP(0) = 5
-        ArrayP(1) = 4
-        ArrayP(2) = 3
-        ArrayP(3) = 2
-        ArrayP(4) = 9
-        ArrayP(5) = 8
-        ArrayP(6) = 7
-        ArrayP(7) = 6
-        ArrayP(8) = 5
-        ArrayP(9) = 4
-        ArrayP(10) = 3
-        ArrayP(11) = 2
-        ArrayP(12) = 9
+        ArrayP(0) = 6
+        ArrayP(1) = 5
+        ArrayP(2) = 4
+        ArrayP(3) = 3
+        ArrayP(4) = 2
+        ArrayP(5) = 9
+        ArrayP(6) = 8
+        ArrayP(7) = 7
+        ArrayP(8) = 6
+        ArrayP(9) = 5
+        ArrayP(10) = 4
+        ArrayP(11) = 3
+        ArrayP(12) = 2
 
         For i = 0 To 12
             ArrayS(i) = ArrayP(i) * ArrayN(i)

@@ -99,7 +99,7 @@ Public Class PN_BotaoFlat
     Protected Overrides Sub OnGotFocus(e As System.EventArgs)
         MyBase.OnGotFocus(e)
         If (Me.Enabled) Then
-            Me.SelectNextControl(Me, True, True, True, True)
+            Me.Parent.SelectNextControl(Me, True, True, True, True)
         End If
     End Sub
 
