@@ -43,19 +43,19 @@ Public Class FiscalDoc
     Private Shared Function Numeric(root As XElement, name As String, maxLen As Integer, required As Boolean) As String
         Dim v = Value(root, name)
         If v = "" AndAlso Not required Then Return ""
-        If v = "" Then Throw New FiscalException("campo <" & name & "> ausente")
-        If v.Length > maxLen OrElse Digits(v) <> v Then Throw New FiscalException("campo <" & name & "> invalido: '" & v & "'")
+        If v = "" Then Throw New FiscalException("campo " & name & " ausente")
+        If v.Length > maxLen OrElse Digits(v) <> v Then Throw New FiscalException("campo " & name & " invalido: '" & v & "'")
         Return v
     End Function
 
     ''' <summary>Reads an Envio document; FiscalException says what cannot be read.</summary>
     Public Shared Function FromEnvio(root As XElement) As FiscalDoc
         If root Is Nothing Then Throw New FiscalException("documento ausente")
-        If root.Name.LocalName <> "Envio" Then Throw New FiscalException("raiz <" & root.Name.LocalName & "> no lugar de <Envio>")
+        If root.Name.LocalName <> "Envio" Then Throw New FiscalException("raiz " & root.Name.LocalName & " no lugar de Envio")
         Dim d As New FiscalDoc()
         d.Kind = Value(root, "ModeloDocumento")
         If Value(root, "Versao") <> "" Then d.Versao = Value(root, "Versao")
-        If Find(root, "ide") Is Nothing Then Throw New FiscalException("grupo <ide> ausente")
+        If Find(root, "ide") Is Nothing Then Throw New FiscalException("grupo ide ausente")
         d.Modelo = Numeric(root, "mod", 2, False)
         If d.Kind = "" Then d.Kind = If(d.Modelo = "65", "NFCe", "NFe")
         Select Case d.Kind
@@ -70,15 +70,15 @@ Public Class FiscalDoc
         d.cNF = Numeric(root, "cNF", 8, d.Kind <> "NFSe")
         d.Serie = Numeric(root, "serie", 3, True)
         d.nNF = Numeric(root, "nNF", 9, True)
-        If CLng(d.nNF) = 0 Then Throw New FiscalException("campo <nNF> zerado")
+        If CLng(d.nNF) = 0 Then Throw New FiscalException("campo nNF zerado")
         d.tpEmis = Numeric(root, "tpEmis", 1, False)
         If d.tpEmis = "" Then d.tpEmis = "1"
         d.tpAmb = Numeric(root, "tpAmb", 1, False)
         If d.tpAmb = "" Then d.tpAmb = "2"
         d.dhEmi = Value(root, "dhEmi")
-        If d.dhEmi = "" Then Throw New FiscalException("campo <dhEmi> ausente")
+        If d.dhEmi = "" Then Throw New FiscalException("campo dhEmi ausente")
         If Not DateTimeOffset.TryParse(d.dhEmi, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d.Emissao) Then
-            Throw New FiscalException("campo <dhEmi> invalido: '" & d.dhEmi & "'")
+            Throw New FiscalException("campo dhEmi invalido: '" & d.dhEmi & "'")
         End If
         d.CNPJ = Digits(Value(root, "CNPJ_emit", "CNPJ", "CnpjEmissor"))
         If d.CNPJ.Length <> 14 Then Throw New FiscalException("CNPJ do emitente ausente ou sem 14 digitos")
@@ -92,7 +92,7 @@ Public Class FiscalDoc
         If d.vNF <> "" Then
             Dim v As Decimal
             If Not Decimal.TryParse(d.vNF, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, v) Then
-                Throw New FiscalException("campo <vNF> invalido: '" & d.vNF & "'")
+                Throw New FiscalException("campo vNF invalido: '" & d.vNF & "'")
             End If
         End If
         Return d

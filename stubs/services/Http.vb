@@ -178,6 +178,7 @@ Public Class HttpResponse
             Case 405 : Return "Method Not Allowed"
             Case 500 : Return "Internal Server Error"
             Case 502 : Return "Bad Gateway"
+            Case 503 : Return "Service Unavailable"
             Case Else : Return "Status"
         End Select
     End Function

@@ -62,7 +62,7 @@ Public Module Invoicy
         If root = "EnvioEvento" OrElse FiscalDoc.Find(doc, "EveDesc") IsNot Nothing Then Return Evento(doc)
         If root.IndexOf("Inutiliza", StringComparison.OrdinalIgnoreCase) >= 0 Then Return Inutiliza(doc)
         If root.IndexOf("Consulta", StringComparison.OrdinalIgnoreCase) >= 0 Then Return Consulta(doc, par)
-        Return Reply("203", "Tipo de documento nao atendido: <" & root & ">")
+        Return Reply("203", "Tipo de documento nao atendido: " & root & "")
     End Function
 
     ' ---------------------------------------------------------------- documents
@@ -86,7 +86,7 @@ Public Module Invoicy
     Private Function Evento(doc As XElement) As HttpResponse
         Dim key = FiscalDoc.Digits(FiscalDoc.Value(doc, "DocChaAcesso", "chNFe"))
         Dim desc = FiscalDoc.Value(doc, "EveDesc")
-        If key.Length <> 44 Then Return Reply("202", "Documento ilegivel: <DocChaAcesso> deve ter 44 digitos")
+        If key.Length <> 44 Then Return Reply("202", "Documento ilegivel: DocChaAcesso deve ter 44 digitos")
         Dim o As Authorizer.Outcome
         If desc.StartsWith("Cancel", StringComparison.OrdinalIgnoreCase) Then
             o = Auth.Cancel(key, FiscalDoc.Value(doc, "EvexJust", "xJust"))
@@ -129,7 +129,7 @@ Public Module Invoicy
             Dim serie = FiscalDoc.Value(doc, "DocSerie", "serie")
             Dim numero = FiscalDoc.Value(doc, "DocNumero", "nNF")
             If cnpj.Length <> 14 OrElse modelo = "" OrElse serie = "" OrElse numero = "" OrElse FiscalDoc.Digits(serie & numero) <> serie & numero Then
-                Return Reply("202", "Documento ilegivel: consulta pede <DocChaAcesso> ou CNPJ, DocModelo, DocSerie e DocNumero")
+                Return Reply("202", "Documento ilegivel: consulta pede DocChaAcesso ou CNPJ, DocModelo, DocSerie e DocNumero")
             End If
             key = Auth.FindByNumber(cnpj, modelo, serie, numero)
             If key = "" Then
@@ -137,7 +137,7 @@ Public Module Invoicy
                 Return Reply("100", "Requisicao processada", Documento(modelo, numero, serie, nf, "", "", ""))
             End If
         End If
-        If key.Length <> 44 Then Return Reply("202", "Documento ilegivel: <DocChaAcesso> deve ter 44 digitos")
+        If key.Length <> 44 Then Return Reply("202", "Documento ilegivel: DocChaAcesso deve ter 44 digitos")
         Dim o = Auth.Lookup(key)
         Dim wants = Function(n As String)
                         Dim v = If(par Is Nothing, "", FiscalDoc.Value(par, n).ToUpperInvariant())

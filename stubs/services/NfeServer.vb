@@ -93,7 +93,7 @@ Public Module NfeServer
         Dim envio = If(param Is Nothing, Nothing, param.DescendantsAndSelf().FirstOrDefault(Function(e) e.Name.LocalName = "Envio"))
         Dim d As FiscalDoc
         Try
-            If envio Is Nothing Then Throw New FiscalException("documento <Envio> nao encontrado no parametro")
+            If envio Is Nothing Then Throw New FiscalException("documento Envio nao encontrado no parametro")
             d = FiscalDoc.FromEnvio(envio)
             If d.Kind = "NFSe" Then Throw New FiscalException("NFS-e nao e atendida por este servico")
         Catch ex As FiscalException

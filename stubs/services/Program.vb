@@ -111,7 +111,7 @@ Public Module Program
 
     Private Sub Answer(req As HttpRequest, stream As Stream)
         Dim resp As HttpResponse
-        Dim service As String = "other"
+        Dim service As String = ServiceOf(req.Host)
         Try
             resp = Dispatch(req, service)
         Catch ex As Exception
@@ -125,24 +125,26 @@ Public Module Program
 
     ''' <summary>Picks the stand-in by host name.</summary>
     Private Function Dispatch(req As HttpRequest, ByRef service As String) As HttpResponse
-        Select Case req.Host
-            Case "nfe.servidor.example"
-                service = "nfe"
-                Return NfeServer.Handle(req)
-            Case "nfce-downloads.example"
-                service = "nfce-downloads"
-                Return NfeServer.HandlePdfDownload(req)
-            Case "app.invoicy.com.br", "web.invoicy.com.br", "homolog.invoicy.com.br"
-                service = "invoicy"
-                Return Invoicy.Handle(req)
-            Case "xml-service.example"
-                service = "xmlservice"
-                Return XmlService.Handle(req)
-            Case "cep.republicavirtual.com.br"
-                service = "cep"
-                Return Cep.Handle(req)
+        service = ServiceOf(req.Host)
+        Select Case service
+            Case "nfe" : Return NfeServer.Handle(req)
+            Case "nfce-downloads" : Return NfeServer.HandlePdfDownload(req)
+            Case "invoicy" : Return Invoicy.Handle(req)
+            Case "xmlservice" : Return XmlService.Handle(req)
+            Case "cep" : Return Cep.Handle(req)
             Case Else
                 Return HttpResponse.Text(502, "StandIn: no stand-in for host '" & req.Host & "'")
+        End Select
+    End Function
+
+    Private Function ServiceOf(host As String) As String
+        Select Case host
+            Case "nfe.servidor.example" : Return "nfe"
+            Case "nfce-downloads.example" : Return "nfce-downloads"
+            Case "app.invoicy.com.br", "web.invoicy.com.br", "homolog.invoicy.com.br" : Return "invoicy"
+            Case "xml-service.example" : Return "xmlservice"
+            Case "cep.republicavirtual.com.br" : Return "cep"
+            Case Else : Return "other"
         End Select
     End Function
 

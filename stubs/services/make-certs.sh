@@ -9,6 +9,10 @@
 # then:   cert-sync --user <outdir>/ca.crt   (Mono's per-user trust store, ~/.config/.mono)
 # An existing CA/server pair in <outdir> is kept, so the trust already given stays valid;
 # delete the folder to start again.
+# Note: `cert-sync --user FILE` makes the user store hold exactly the certificates in FILE (others
+# are removed), and its BTLS store names files by subject hash, so a new CA with the same subject
+# as a trusted one is added and then removed in the same run. Each CA made here therefore gets a
+# unique subject, and the BTLS store is checked (and synced again) afterwards.
 set -euo pipefail
 
 out="${1:?usage: make-certs.sh <outdir>}"
@@ -20,7 +24,7 @@ cd "$out"
 if [[ ! -s ca.key || ! -s ca.crt ]]; then
   openssl req -x509 -newkey rsa:2048 -nodes -sha256 -days 3650 \
     -keyout ca.key -out ca.crt \
-    -subj "/O=ZendaRia stand-ins/CN=ZendaRia local test CA" \
+    -subj "/O=ZendaRia stand-ins/CN=ZendaRia local test CA $(date +%Y%m%d%H%M%S)-$RANDOM" \
     -addext "basicConstraints=critical,CA:TRUE" \
     -addext "keyUsage=critical,keyCertSign,cRLSign" 2>/dev/null
 fi
@@ -46,7 +50,19 @@ EXT
 fi
 
 # Trust the CA for Mono (the user running the program and the tests).
+btls_has_ca() {
+  local want f
+  want=$(openssl x509 -in ca.crt -noout -fingerprint -sha256)
+  for f in "$HOME"/.config/.mono/new-certs/Trust/*; do
+    [[ -f "$f" ]] && [[ "$(openssl x509 -in "$f" -noout -fingerprint -sha256 2>/dev/null)" == "$want" ]] && return 0
+  done
+  return 1
+}
 if command -v cert-sync >/dev/null 2>&1; then
-  cert-sync --quiet --user ca.crt || cert-sync --user ca.crt
+  for try in 1 2; do
+    cert-sync --quiet --user ca.crt
+    btls_has_ca && break
+  done
+  btls_has_ca || { echo "make-certs: Mono's BTLS store does not hold $(pwd)/ca.crt" >&2; exit 1; }
 fi
 echo "certificates in $(pwd): ca.crt server.pfx"
