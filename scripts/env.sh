@@ -14,7 +14,7 @@ cp src/Schemas/*.xsd /VeltaTia/Conector/Schemas/
 cp stubs/PDFView/bin/Debug/net48/PDFView.exe /VeltaTia/P.Auxiliares/SumatraPDF/
 if [ -z "${DISPLAY:-}" ]; then
   export DISPLAY=:77
-  [ -e /tmp/.X11-unix/X77 ] || (Xvfb :77 -screen 0 1024x768x24 >/dev/null 2>&1 &)
+  pgrep -f "Xvfb :77" >/dev/null || (Xvfb :77 -screen 0 1024x768x24 >/dev/null 2>&1 &)
   sleep 1
 fi
 export STANDIN_PORT=${STANDIN_PORT:-3128}

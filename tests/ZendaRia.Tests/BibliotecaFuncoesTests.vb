@@ -1,13 +1,11 @@
 Imports System.Globalization
 Imports System.Threading
 
-''' <summary>AFuncoes (job 10), Mascara and Validador_NumeroTelefone (job 11).</summary>
-Public Class BibliotecaFuncoesTests
-
-    Const Pasta As String = "/VeltaTia/TesteBiblioteca/"
+''' <summary>Helpers of the Biblioteca* tests.</summary>
+Friend Module Biblioteca
 
     ''' <summary>Runs the check in the culture the program is written for.</summary>
-    Shared Sub EmPtBR(verifica As Action)
+    Sub EmPtBR(verifica As Action)
         Dim anterior = Thread.CurrentThread.CurrentCulture
         Thread.CurrentThread.CurrentCulture = New CultureInfo("pt-BR")
         Try
@@ -16,6 +14,13 @@ Public Class BibliotecaFuncoesTests
             Thread.CurrentThread.CurrentCulture = anterior
         End Try
     End Sub
+
+End Module
+
+''' <summary>AFuncoes (job 10), Mascara and Validador_NumeroTelefone (job 11).</summary>
+Public Class BibliotecaFuncoesTests
+
+    Const Pasta As String = "/VeltaTia/TesteBiblioteca/"
 
     <Fact>
     Sub Confere_CPF_e_CNPJ_pelos_digitos_verificadores()
@@ -143,13 +148,12 @@ Public Class BibliotecaFuncoesTests
         Assert.True(IO.File.Exists(Visor & "PDFView.exe"))
         Dim fila = Visor & "Spool/Impressora Teste/"
         If Directory.Exists(fila) Then Directory.Delete(fila, True)
-        Directory.CreateDirectory(Pasta)
-        IO.File.WriteAllText(Pasta & "doc.pdf", "%PDF-1.4 teste")
-        AFuncoes.PDF_Print2("C:\VeltaTia\TesteBiblioteca\doc.html", "Impressora Teste")
-        Dim limite = Date.Now.AddSeconds(20)
-        Do Until Directory.Exists(fila) AndAlso Directory.GetFiles(fila).Length > 0 OrElse Date.Now > limite
-            Thread.Sleep(100)
-        Loop
+        ' PDF_Print2 lower-cases the path when it swaps .html for .pdf: a lower-case folder, as Linux
+        ' tells case apart.
+        Directory.CreateDirectory("/tmp/zendaria-impressao")
+        IO.File.WriteAllText("/tmp/zendaria-impressao/doc.pdf", "%PDF-1.4 teste")
+        AFuncoes.PDF_Print2("C:\tmp\zendaria-impressao\doc.html", "Impressora Teste")
+        Assert.True(Conector.Espera(Function() Directory.Exists(fila) AndAlso Directory.GetFiles(fila).Length > 0, 20), "nada impresso em " & fila)
         Dim impresso = Directory.GetFiles(fila).Single()
         Thread.Sleep(300)
         Assert.Equal("%PDF-1.4 teste", IO.File.ReadAllText(impresso))

@@ -8,7 +8,7 @@ Imports System.Text.RegularExpressions
 Public Class ConectorTests
 
     Private Const Pasta = Conector.Pasta
-    Private Shared ReadOnly Desconhecida As String = "35" & New String("9"c, 42)
+    Private Const Desconhecida = "35261299888777000106550010000000011000000015"
 
     Private Shared Function Evento(chave As String) As String
         Return "<EnvioEvento><ModeloDocumento>NFe</ModeloDocumento><Versao>4.00</Versao><Evento><CNPJ_emit>11222333000181</CNPJ_emit>" &

@@ -1,0 +1,118 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Threading
+Imports MySql.Data.MySqlClient
+
+''' <summary>BancoDados on the local MariaDB (job 12) and Downloads (job 13).</summary>
+Public Class BibliotecaDadosTests
+
+    Const Pasta As String = "/VeltaTia/TesteBiblioteca/"
+
+    ''' <summary>VeltaTia.ini next to the program, as ConectaBanco reads it.</summary>
+    Shared Sub Conecta()
+        IO.File.WriteAllText(Path.Combine(AFuncoes.App_Path(), "VeltaTia.ini"), "[Gestor]" & vbLf & "IPServidor=127.0.0.1" & vbLf & "BDCliente=veltatia" & vbLf)
+        BancoDados.ConectaBanco()
+    End Sub
+
+    Shared Function PortaLivre() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        PortaLivre = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+    End Function
+
+    Shared Function Aceita(porta As Integer) As Boolean
+        Try
+            Using c As New TcpClient("127.0.0.1", porta)
+                Return True
+            End Using
+        Catch ex As SocketException
+            Return False
+        End Try
+    End Function
+
+    <Fact>
+    Sub ConectaBanco_abre_o_servidor_do_VeltaTia_ini()
+        BancoDados.ADOCom.Close()
+        Conecta()
+        Assert.Equal(ConnectionState.Open, BancoDados.ADOCom.State)
+        Assert.Equal("127.0.0.1", BancoDados.ADOCom.DataSource)
+        Assert.Equal("veltatia", BancoDados.ADOCom.Database)
+    End Sub
+
+    <Fact>
+    Sub Config_VeltaTia_cria_le_e_sobrescreve()
+        Conecta()
+        BancoDados.Comando_SQL("DELETE FROM configpn WHERE Codigo = 'Teste-Biblioteca'")
+        Assert.Equal("padrao", BancoDados.Config_VeltaTia("Teste-Biblioteca", "padrao"))
+        Assert.Equal("padrao", BancoDados.Config_VeltaTia("Teste-Biblioteca", "outro"))
+        Assert.Equal("novo", BancoDados.Config_VeltaTia("Teste-Biblioteca", "novo", varSET:=True))
+        Assert.Equal("novo", BancoDados.Config_VeltaTia("Teste-Biblioteca", "outro"))
+        Assert.Equal("outro", BancoDados.Config_VeltaTia("Teste-Biblioteca", "outro", varEmpresa:="7"))
+        Dim c As New MySqlCommand("SELECT CONCAT(COUNT(*), '-', MIN(DataUsuIND)) FROM configpn WHERE Codigo = 'Teste-Biblioteca'", BancoDados.ADOCom)
+        Assert.Equal("2-" & Date.Now.ToString("yyyyMMdd"), c.ExecuteScalar())
+    End Sub
+
+    <Fact>
+    Sub Confere_Hora_Servidor_aceita_o_relogio_do_servidor()
+        Conecta()
+        BancoDados.Comando_SQL("REPLACE INTO configpn (CodigoLoja, N_Terminal, Codigo, Valor) VALUES ('*', '*', 'Teste-Hora', '" & Date.Now.Ticks & "')")
+        Dim hora As String = ""
+        Assert.True(BancoDados.Confere_Hora_Servidor(hora))
+        Assert.InRange(CDate(hora), Date.Now.AddMinutes(-5), Date.Now.AddMinutes(5))
+    End Sub
+
+    <Fact>
+    Sub Comando_SQL_conta_linhas_reconecta_e_engole_erros()
+        Conecta()
+        BancoDados.Comando_SQL("DELETE FROM configpn WHERE Codigo = 'Teste-SQL'")
+        Assert.Equal(1L, BancoDados.Comando_SQL("INSERT INTO configpn (CodigoLoja, N_Terminal, Codigo, Valor) VALUES ('*', '*', 'Teste-SQL', '1')"))
+        Assert.Equal(0L, BancoDados.Comando_SQL("UPDATE tabela_que_nao_existe SET a = 1"))
+        BancoDados.ADOCom.Close()
+        Assert.Equal(1L, BancoDados.Comando_SQL("DELETE FROM configpn WHERE Codigo = 'Teste-SQL'"))
+        Assert.Equal(ConnectionState.Open, BancoDados.ADOCom.State)
+    End Sub
+
+    <Fact>
+    Sub Web_Down_baixa_e_apaga_o_arquivo_sem_resposta()
+        If Directory.Exists(Pasta & "Down") Then Directory.Delete(Pasta & "Down", True)
+        Dim mudo As New TcpListener(IPAddress.Loopback, 0)
+        mudo.Start()
+        Try
+            Dim porta = CType(mudo.LocalEndpoint, IPEndPoint).Port
+            Assert.False(Downloads.Web_Down("http://127.0.0.1:" & porta & "/nfce.pdf", "C:\VeltaTia\TesteBiblioteca\Down\nfce.pdf"))
+            Assert.False(IO.File.Exists(Pasta & "Down/nfce.pdf"))
+        Finally
+            mudo.Stop()
+        End Try
+        ' The cancelled client's completion event comes late and would mark the next download
+        ' complete: let it arrive first.
+        Thread.Sleep(1000)
+        Application.DoEvents()
+        Dim endereco = "http://cep.republicavirtual.com.br/web_cep.php?cep=20040020&formato=xml"
+        Assert.True(Downloads.Web_Down(endereco, "C:\VeltaTia\TesteBiblioteca\Down\cep.xml"))
+        Assert.Equal(New WebClient().DownloadData(endereco), IO.File.ReadAllBytes(Pasta & "Down/cep.xml"))
+    End Sub
+
+    <Fact>
+    Sub UploadFile_envia_ao_FTP()
+        Dim raiz = Path.Combine(Path.GetTempPath(), "zendaria-ftp")
+        If Directory.Exists(raiz) Then Directory.Delete(raiz, True)
+        Directory.CreateDirectory(raiz)
+        Directory.CreateDirectory(Pasta)
+        IO.File.WriteAllText(Pasta & "envio.txt", "conteudo do envio")
+        Dim porta = PortaLivre()
+        Dim ftp = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p " & porta & " -w -d " & raiz & " -u teste -P senha") With {.UseShellExecute = False})
+        Try
+            Assert.True(Conector.Espera(Function() Aceita(porta), 15), "o servidor FTP não abriu")
+            Dim envio = Tasks.Task.Run(Sub() Downloads.UploadFile("C:\VeltaTia\TesteBiblioteca\envio.txt", "ftp://127.0.0.1:" & porta & "/recebido.txt", "teste", "senha"))
+            Assert.True(envio.Wait(30000), "UploadFile não terminou (caixa de erro?)")
+            Assert.True(Conector.Espera(Function() IO.File.Exists(raiz & "/recebido.txt") AndAlso New FileInfo(raiz & "/recebido.txt").Length = 17, 10))
+            Assert.Equal("conteudo do envio", IO.File.ReadAllText(raiz & "/recebido.txt"))
+        Finally
+            ftp.Kill()
+            ftp.WaitForExit()
+        End Try
+    End Sub
+
+End Class

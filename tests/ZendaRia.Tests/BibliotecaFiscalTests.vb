@@ -1,0 +1,99 @@
+Imports System.Security.Cryptography
+Imports System.Security.Cryptography.X509Certificates
+Imports PdfSharp.Pdf
+Imports PdfSharp.Pdf.IO
+
+''' <summary>VeltaTia_Fiscal.Seguranca (job 16) and Af_PDF.PDF_Teste (job 17).</summary>
+Public Class BibliotecaFiscalTests
+
+    Shared Function Bytes(hex As String) As Byte()
+        Return Enumerable.Range(0, hex.Length \ 2).Select(Function(i) Convert.ToByte(hex.Substring(i * 2, 2), 16)).ToArray()
+    End Function
+
+    <Fact>
+    Sub Obter_Assinatura_AES_cifra_com_chave_nova_a_cada_vez()
+        Dim s As New VeltaTia_Fiscal.Seguranca
+        Dim a = s.Obter_Assinatura_AES("0123456789abcdef")
+        Assert.Matches("^[0-9a-f]{64}$", a)
+        Assert.NotEqual(a, s.Obter_Assinatura_AES("0123456789abcdef"))
+        Assert.Equal(32, s.Obter_Assinatura_AES("").Length)
+    End Sub
+
+    <Fact>
+    Sub Cria_Chave_por_tipo()
+        Dim s As New VeltaTia_Fiscal.Seguranca
+        Assert.Equal(48, s.Cria_Chave(1).Length)
+        Assert.Equal(16, s.Cria_Chave(2).Length)
+        Assert.Equal(32, s.Cria_Chave(3).Length)
+        Assert.Null(s.Cria_Chave(4))
+    End Sub
+
+    ''' <summary>Runs a shell command in the folder; its output.</summary>
+    Shared Function Sh(comando As String, pasta As String) As String
+        Dim p = Process.Start(New ProcessStartInfo("/bin/sh", "-c """ & comando & """") With {
+            .WorkingDirectory = pasta, .UseShellExecute = False, .RedirectStandardOutput = True})
+        Sh = p.StandardOutput.ReadToEnd().Trim()
+        p.WaitForExit()
+        Assert.Equal(0, p.ExitCode)
+    End Function
+
+    <Fact>
+    Sub Obter_Assinatura_RSA_usa_o_certificado_do_usuario()
+        Dim s As New VeltaTia_Fiscal.Seguranca
+        Dim nome = "ZendaRia Teste Assinatura"
+        Dim pasta = Path.Combine(Path.GetTempPath(), "zendaria-cert")
+        Directory.CreateDirectory(pasta)
+        Sh("openssl req -x509 -newkey rsa:2048 -nodes -days 2 -subj '/CN=" & nome & "' -keyout c.key -out c.crt 2>/dev/null && " &
+           "openssl pkcs12 -export -inkey c.key -in c.crt -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1 -passout pass:teste -out c.pfx", pasta)
+        Dim cert As New X509Certificate2(Path.Combine(pasta, "c.pfx"), "teste", X509KeyStorageFlags.Exportable Or X509KeyStorageFlags.PersistKeySet)
+        ' Mono validates against the Root store and the hashed folder new-certs/Trust (as cert-sync fills it).
+        Dim confianca = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "new-certs", "Trust",
+                                     Sh("openssl x509 -in c.crt -noout -subject_hash", pasta) & ".0")
+        Directory.CreateDirectory(Path.GetDirectoryName(confianca))
+        System.IO.File.Copy(Path.Combine(pasta, "c.crt"), confianca, True)
+        Dim lojas = {New X509Store(StoreName.My, StoreLocation.CurrentUser), New X509Store(StoreName.Root, StoreLocation.CurrentUser)}
+        For Each l In lojas
+            l.Open(OpenFlags.ReadWrite)
+            l.Add(cert)
+        Next
+        Try
+            Dim assinatura = s.Obter_Assinatura_RSA("texto assinado", nome)
+            Assert.Equal(512, assinatura.Length)
+            Dim texto = CType(cert.PrivateKey, RSACryptoServiceProvider).Decrypt(Bytes(assinatura), False)
+            Assert.Equal("texto assinado", Text.Encoding.UTF8.GetString(texto))
+            Assert.Equal("", s.Obter_Assinatura_RSA("texto", ""))
+            Assert.Equal("", s.Obter_Assinatura_RSA("texto", "Certificado Que Nao Existe"))
+        Finally
+            For Each l In lojas
+                l.Remove(cert)
+                l.Close()
+            Next
+            System.IO.File.Delete(confianca)
+        End Try
+    End Sub
+
+    <Fact>
+    Sub PDF_Teste_grava_TEste2_com_a_segunda_pagina_de_500_pontos()
+        If PdfSharp.Fonts.GlobalFontSettings.FallbackFontResolver Is Nothing Then
+            PdfSharp.Fonts.GlobalFontSettings.FallbackFontResolver = New PdfSharp.Snippets.Font.FailsafeFontResolver()
+        End If
+        Using origem As New PdfDocument
+            origem.AddPage().Height = PdfSharp.Drawing.XUnit.FromPoint(800)
+            origem.Save("/TESTE.pdf")
+        End Using
+        System.IO.File.Delete("/TEste2.pdf")
+        Try
+            Af_PDF.PDF_Teste()
+        Catch ex As ComponentModel.Win32Exception
+            ' Its last step opens the saved file with Process.Start, which Mono 6.8 refuses for a
+            ' document ("Access denied", mono/mono#17204, mended only in 6.12).
+        End Try
+        Using resultado = PdfReader.Open("/TEste2.pdf", PdfDocumentOpenMode.Import)
+            Assert.Equal(2, resultado.PageCount)
+            Assert.Equal(800, resultado.Pages(0).Height.Point)
+            Assert.Equal(500, resultado.Pages(1).Height.Point)
+            Assert.Equal("Relatório", resultado.Info.Title)
+        End Using
+    End Sub
+
+End Class
