@@ -76,6 +76,13 @@ Public Class BibliotecaDadosTests
     <Fact>
     Sub Web_Down_baixa_e_apaga_o_arquivo_sem_resposta()
         If Directory.Exists(Pasta & "Down") Then Directory.Delete(Pasta & "Down", True)
+        Dim endereco = "http://cep.republicavirtual.com.br/web_cep.php?cep=20040020&formato=xml"
+        Assert.True(Downloads.Web_Down(endereco, "C:\VeltaTia\TesteBiblioteca\Down\cep.xml"))
+        Assert.Equal(New WebClient().DownloadData(endereco), IO.File.ReadAllBytes(Pasta & "Down/cep.xml"))
+        ' Web_Down may return at 100% before the client's completion event, which would then mark
+        ' the next download complete: let it arrive first.
+        Thread.Sleep(1000)
+        Application.DoEvents()
         Dim mudo As New TcpListener(IPAddress.Loopback, 0)
         mudo.Start()
         Try
@@ -85,13 +92,6 @@ Public Class BibliotecaDadosTests
         Finally
             mudo.Stop()
         End Try
-        ' The cancelled client's completion event comes late and would mark the next download
-        ' complete: let it arrive first.
-        Thread.Sleep(1000)
-        Application.DoEvents()
-        Dim endereco = "http://cep.republicavirtual.com.br/web_cep.php?cep=20040020&formato=xml"
-        Assert.True(Downloads.Web_Down(endereco, "C:\VeltaTia\TesteBiblioteca\Down\cep.xml"))
-        Assert.Equal(New WebClient().DownloadData(endereco), IO.File.ReadAllBytes(Pasta & "Down/cep.xml"))
     End Sub
 
     <Fact>
