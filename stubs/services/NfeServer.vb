@@ -30,8 +30,7 @@ Public Module NfeServer
     Public Function Handle(req As HttpRequest) As HttpResponse
         Dim ops = OpsFor(req.Path)
         If req.Method = "GET" Then
-            If req.Query.ToLowerInvariant().StartsWith("wsdl") Then Return HttpResponse.Xml(200, Wsdl(req, ops))
-            Return HttpResponse.Text(405, "StandIn nfe.servidor.example: SOAP service, POST only (GET ?wsdl for the description)")
+            Return HttpResponse.Text(405, "StandIn nfe.servidor.example: SOAP service, POST only")
         End If
         If req.Method <> "POST" Then Return HttpResponse.Text(405, "StandIn nfe.servidor.example: POST only")
 
@@ -231,55 +230,5 @@ Public Module NfeServer
                                 New XElement(ns + "Body", New XElement(ns + "Fault",
                                     New XElement("faultcode", code), New XElement("faultstring", text))))
         Return HttpResponse.Xml(500, "<?xml version=""1.0"" encoding=""utf-8""?>" & env.ToString(SaveOptions.DisableFormatting))
-    End Function
-
-    ''' <summary>A document/literal WSDL of the operations this path answers (XmlNode parts as any content).</summary>
-    Private Function Wsdl(req As HttpRequest, ops As String()) As String
-        Dim w As XNamespace = "http://schemas.xmlsoap.org/wsdl/"
-        Dim s As XNamespace = "http://schemas.xmlsoap.org/wsdl/soap/"
-        Dim xs As XNamespace = "http://www.w3.org/2001/XMLSchema"
-        Dim tns As XNamespace = Tempuri
-        Dim svc = If(ops Is RecebeOps, "WSRecebeXML", If(ops Is ArquivoOps, "WSArquivoXML", "CalsaRex"))
-        Dim schema = New XElement(xs + "schema", New XAttribute("elementFormDefault", "qualified"), New XAttribute("targetNamespace", Tempuri))
-        Dim pt = New XElement(w + "portType", New XAttribute("name", svc & "Soap"))
-        Dim bd = New XElement(w + "binding", New XAttribute("name", svc & "Soap"), New XAttribute("type", "tns:" & svc & "Soap"),
-                              New XElement(s + "binding", New XAttribute("transport", "http://schemas.xmlsoap.org/soap/http")))
-        Dim defs = New XElement(w + "definitions", New XAttribute(XNamespace.Xmlns + "wsdl", w.NamespaceName),
-                                New XAttribute(XNamespace.Xmlns + "soap", s.NamespaceName), New XAttribute(XNamespace.Xmlns + "s", xs.NamespaceName),
-                                New XAttribute(XNamespace.Xmlns + "tns", Tempuri), New XAttribute("targetNamespace", Tempuri),
-                                New XElement(w + "types", schema))
-        Dim anyType = Function(n As String) New XElement(xs + "element", New XAttribute("minOccurs", "0"), New XAttribute("maxOccurs", "1"), New XAttribute("name", n),
-                                                  New XElement(xs + "complexType", New XAttribute("mixed", "true"),
-                                                      New XElement(xs + "sequence", New XElement(xs + "any"))))
-        Dim strType = Function(n As String) New XElement(xs + "element", New XAttribute("minOccurs", "0"), New XAttribute("maxOccurs", "1"), New XAttribute("name", n), New XAttribute("type", "s:string"))
-        For Each o In ops
-            Dim name = o.Split(":"c)(0)
-            Dim pars = o.Split(":"c)(1).Split({","c}, StringSplitOptions.RemoveEmptyEntries)
-            Dim inSeq = New XElement(xs + "sequence")
-            For Each p In pars
-                inSeq.Add(If(p.StartsWith("varXML"), anyType(p), strType(p)))
-            Next
-            Dim outSeq = New XElement(xs + "sequence")
-            If name = "HelloWorld" Then
-                outSeq.Add(strType(name & "Result"))
-            ElseIf name <> "Recebe_Log" Then
-                outSeq.Add(anyType(name & "Result"))
-            End If
-            schema.Add(New XElement(xs + "element", New XAttribute("name", name), New XElement(xs + "complexType", inSeq)),
-                       New XElement(xs + "element", New XAttribute("name", name & "Response"), New XElement(xs + "complexType", outSeq)))
-            defs.Add(New XElement(w + "message", New XAttribute("name", name & "SoapIn"), New XElement(w + "part", New XAttribute("name", "parameters"), New XAttribute("element", "tns:" & name))),
-                     New XElement(w + "message", New XAttribute("name", name & "SoapOut"), New XElement(w + "part", New XAttribute("name", "parameters"), New XAttribute("element", "tns:" & name & "Response"))))
-            pt.Add(New XElement(w + "operation", New XAttribute("name", name),
-                                New XElement(w + "input", New XAttribute("message", "tns:" & name & "SoapIn")),
-                                New XElement(w + "output", New XAttribute("message", "tns:" & name & "SoapOut"))))
-            bd.Add(New XElement(w + "operation", New XAttribute("name", name),
-                                New XElement(s + "operation", New XAttribute("soapAction", Tempuri & name), New XAttribute("style", "document")),
-                                New XElement(w + "input", New XElement(s + "body", New XAttribute("use", "literal"))),
-                                New XElement(w + "output", New XElement(s + "body", New XAttribute("use", "literal")))))
-        Next
-        defs.Add(pt, bd, New XElement(w + "service", New XAttribute("name", svc),
-                                      New XElement(w + "port", New XAttribute("name", svc & "Soap"), New XAttribute("binding", "tns:" & svc & "Soap"),
-                                                   New XElement(s + "address", New XAttribute("location", req.Scheme & "://" & req.Host & req.Path)))))
-        Return "<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf & defs.ToString()
     End Function
 End Module
