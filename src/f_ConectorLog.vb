@@ -4,13 +4,14 @@
 ''' </summary>
 Public Class f_ConectorLog
 
-    Private _varConector As New c_ExecutaWS
+    Private _varConector As c_ExecutaWS
 
     Private Sub f_ConectorLog_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         LblVersao.Text = My.Application.Info.Version.ToString
     End Sub
 
     Private Sub f_ConectorLog_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
+        _varConector = New c_ExecutaWS
         _varConector.ExecutaWS()
     End Sub
 
