@@ -70,6 +70,10 @@ Module Downloads
             ' The cancelled client raises its completion event too, which sets the flag.
             Exit Function
         Else 'foi baixado
+            ' The 100% progress can come before the client has written and closed the file.
+            Do While httpClient.IsBusy
+                Application.DoEvents()
+            Loop
             Dim flinfo As New IO.FileInfo(varArquivoDestino)
             Dim varLen As Long = flinfo.Length
             ' An empty file counts as a failed download.
