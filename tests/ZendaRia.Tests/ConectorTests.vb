@@ -68,28 +68,33 @@ Public Class ConectorTests
 
     <Fact>
     Sub Pausa_mostra_LblParado_e_para_o_laco_e_retomar_o_reinicia()
-        Dim f As f_ConectorLog = Nothing
-        Dim t As New Thread(Sub()
-                                f = Global.ZendaRia.My.MyProject.Forms.f_ConectorLog
-                                Application.Run(f)
-                            End Sub) With {.IsBackground = True}
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        Dim vezes = Function(texto As String) Regex.Matches(If(f IsNot Nothing AndAlso f.IsHandleCreated, CStr(f.Invoke(Function() f.txtLog.Text)), ""), texto).Count
+        ' On this thread only (Mono's X11 driver wants one UI thread): a timer, whose ticks the
+        ' loop's own DoEvents delivers, presses pause each time the loop has (re)started.
+        Dim f = Global.ZendaRia.My.MyProject.Forms.f_ConectorLog
+        Dim vezes = Function(texto As String) Regex.Matches(f.txtLog.Text, texto).Count
+        Dim relogio As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler relogio.Tick, Sub()
+                                     If vezes("Conector Iniciado") > vezes("Conector Pausado") And Not f.LblParado.Visible Then f.cmdPausa.PerformClick()
+                                 End Sub
+        relogio.Start()
+        f.Show()
+        Assert.True(Conector.Espera(Function()
+                                        Application.DoEvents()
+                                        Return vezes("Conector Pausado") = 1
+                                    End Function))
+        Assert.True(f.LblParado.Visible)
+        Dim hora = f.LblHora.Text
+        Conector.Espera(Function()
+                            Application.DoEvents()
+                            Return False
+                        End Function, 2)
+        Assert.Equal(hora, f.LblHora.Text)
 
-        Assert.True(Conector.Espera(Function() vezes("Conector Iniciado") = 1))
-        f.BeginInvoke(Sub() f.cmdPausa.PerformClick())
-        Assert.True(Conector.Espera(Function() vezes("Conector Pausado") = 1))
-        Assert.True(CBool(f.Invoke(Function() f.LblParado.Visible)))
-        Dim hora = CStr(f.Invoke(Function() f.LblHora.Text))
-        Thread.Sleep(1500)
-        Assert.Equal(hora, CStr(f.Invoke(Function() f.LblHora.Text)))
-
-        f.BeginInvoke(Sub() f.cmdPausa.PerformClick())
-        Assert.True(Conector.Espera(Function() vezes("Conector Iniciado") = 2))
-        Assert.False(CBool(f.Invoke(Function() f.LblParado.Visible)))
-        f.BeginInvoke(Sub() f.cmdPausa.PerformClick())
-        Assert.True(Conector.Espera(Function() vezes("Conector Pausado") = 2))
+        f.cmdPausa.PerformClick()
+        relogio.Stop()
+        f.Hide()
+        Assert.Equal(2, vezes("Conector Iniciado"))
+        Assert.Equal(2, vezes("Conector Pausado"))
     End Sub
 
     ''' <summary>Whether the stand-in of that service received, since the given moment, a request holding the text.</summary>
