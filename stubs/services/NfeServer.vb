@@ -29,10 +29,7 @@ Public Module NfeServer
 
     Public Function Handle(req As HttpRequest) As HttpResponse
         Dim ops = OpsFor(req.Path)
-        If req.Method = "GET" Then
-            Return HttpResponse.Text(405, "StandIn nfe.servidor.example: SOAP service, POST only")
-        End If
-        If req.Method <> "POST" Then Return HttpResponse.Text(405, "StandIn nfe.servidor.example: POST only")
+        If req.Method <> "POST" Then Return HttpResponse.Text(405, "StandIn nfe.servidor.example: SOAP service, POST only")
 
         Dim env As XElement
         Try
