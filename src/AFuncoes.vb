@@ -115,6 +115,7 @@ Partial Module AFuncoes
 			pStart.WindowStyle = ProcessWindowStyle.Hidden
 			Dim p As System.Diagnostics.Process = System.Diagnostics.Process.Start(pStart)
 			Application.DoEvents()
+			Return True
 		Catch ex As Exception
 			MsgBox("Problemas ao imprimir PDF." & vbNewLine & ex.Message & vbNewLine & varArquivoPDF, vbInformation, "Aviso")
 		End Try
@@ -323,6 +324,7 @@ Partial Module AFuncoes
 		Texto = Replace(Texto, vbLf, "")
 		'toda a acentuação é substituída por submitir então letras sem acento
 		Texto = Replace(Texto, "á", "a")
+		Texto = Replace(Texto, "à", "a")
 		Texto = Replace(Texto, "ã", "a")
 		Texto = Replace(Texto, "â", "a")
 		Texto = Replace(Texto, "é", "e")
@@ -337,6 +339,7 @@ Partial Module AFuncoes
 		Texto = Replace(Texto, "º", ".")
 
 		Texto = Replace(Texto, "Á", "A")
+		Texto = Replace(Texto, "À", "A")
 		Texto = Replace(Texto, "Ã", "A")
 		Texto = Replace(Texto, "Â", "A")
 		Texto = Replace(Texto, "É", "E")
@@ -664,8 +667,9 @@ Partial Module AFuncoes
 		End If
 	End Function
 	''' <summary>
-	''' Cents are truncated, not rounded. The tiny epsilon absorbs binary error: 0.29 * 100 is
-	''' 28.999999999999996, which would otherwise truncate to 28. With zero reais no REAL label is
+	''' Cents are truncated, not rounded. The small epsilon absorbs binary error: 0.29 * 100 is
+	''' 28.999999999999996, which would otherwise truncate to 28, and the error grows with the
+	''' reais (123456.78 leaves 77.9999999998836 cents). With zero reais no REAL label is
 	''' written, and ", " joins the two parts only when both are present.
 	''' </summary>
 	Public Function Numero_Extenso_Moeda(X As Double)
@@ -673,7 +677,7 @@ Partial Module AFuncoes
 		Dim reais_label, centavos_label As String
 
 		reais = Int(X)
-		centavos = Int(((X - Int(X)) * 100) + 0.0000000001)
+		centavos = Int(((X - Int(X)) * 100) + 0.0001)
 		reais_label = ""
 		centavos_label = ""
 

@@ -275,7 +275,7 @@ Module FuncoesForm
 
             ' A column past the bitmap's width falls back to column 0. A negative position makes
             ' GetPixel throw, and the Catch then returns with the window only partly coloured.
-            If varEtapa > wMaxEtapa Then
+            If varEtapa >= wMaxEtapa Then
                 varEtapa = 0
             End If
 
@@ -435,7 +435,7 @@ Module FuncoesForm
             varSkin = New Bitmap(Image.FromFile(App_Path() & "\Skin\001.bmp"))
             wMaxEtapa = varSkin.Width  ' Pixels de Cores Disponiveis
 
-            If varEtapa > wMaxEtapa Then
+            If varEtapa >= wMaxEtapa Then
                 varEtapa = 0
             End If
 
@@ -568,7 +568,7 @@ Module FuncoesForm
             varSkin = New Bitmap(Image.FromFile(App_Path() & "\Skin\001.bmp"))
             wMaxEtapa = varSkin.Width  ' Pixels de Cores Disponiveis
 
-            If varEtapa > wMaxEtapa Then
+            If varEtapa >= wMaxEtapa Then
                 varEtapa = 0
             End If
 
@@ -695,7 +695,7 @@ Module FuncoesForm
             varSkin = New Bitmap(Image.FromFile(App_Path() & "\Skin\001.bmp"))
             wMaxEtapa = varSkin.Width  ' Pixels de Cores Disponiveis
 
-            If varEtapa > wMaxEtapa Then
+            If varEtapa >= wMaxEtapa Then
                 varEtapa = 0
             End If
 

@@ -169,7 +169,7 @@ Public Class PN_Picture
         MyBase.OnGotFocus(e)
 
         If Me.Enabled Then
-            Dim parent As Control = Me
+            Dim parent As Control = Me.Parent
             parent.SelectNextControl(Me, True, True, True, True)
         End If
 

@@ -159,6 +159,29 @@ Public Class BibliotecaControlesTests
     End Sub
 
     <Fact>
+    Sub Skin_Form_volta_a_coluna_0_quando_a_posicao_chega_a_largura()
+        Dim arquivo = Path.Combine(AFuncoes.App_Path(), "Skin", "001.bmp")
+        Dim original = IO.File.ReadAllBytes(arquivo)
+        Try
+            ' Position 1 reads column 46, the width of this palette: column 0 must stand in for it.
+            Using paleta = Cor(Color.Blue, 46, 91), g = Graphics.FromImage(paleta)
+                g.FillRectangle(Brushes.Red, 0, 0, 1, 91)
+                paleta.Save(arquivo, Imaging.ImageFormat.Bmp)
+            End Using
+            Using f As New Form
+                Dim painel As New Panel, lblPainel As New Label With {.Name = "lblPainel"}
+                painel.Controls.Add(lblPainel)
+                f.Controls.Add(painel)
+                FuncoesForm.Skin_Form(f, 1)
+                Assert.Equal(Color.Red.ToArgb(), f.BackColor.ToArgb())
+                Assert.Equal(Color.Red.ToArgb(), lblPainel.BackColor.ToArgb())
+            End Using
+        Finally
+            IO.File.WriteAllBytes(arquivo, original)
+        End Try
+    End Sub
+
+    <Fact>
     Sub PN_BotaoFlat_troca_a_imagem_e_passa_o_foco()
         Using f As New Form
             Dim botao As New PN_BotaoFlat With {.Size = New Size(100, 40), .BackColor = Color.Transparent,
@@ -192,8 +215,12 @@ Public Class BibliotecaControlesTests
         Using f As New Form
             Dim ligado = Cor(Color.Red, 8, 8), desligado = Cor(Color.Blue, 8, 8), inativo = Cor(Color.Gray, 8, 8)
             Dim p As New PN_Picture With {.PN_ImageOn = ligado, .PN_ImageOff = desligado, .PN_ImageDisabled = inativo}
-            f.Controls.Add(p)
+            Dim antes As New TextBox, depois As New TextBox With {.Top = 50}
+            f.Controls.AddRange({antes, p, depois})
             f.Show()
+            Assert.Same(antes, f.ActiveControl)
+            Dispara(p, "OnGotFocus", EventArgs.Empty)
+            Assert.Same(depois, f.ActiveControl)
             p.PN_Checked = True
             Assert.NotSame(ligado, p.Image)
             Assert.Equal(Color.Red.ToArgb(), Centro(p.Image).ToArgb())

@@ -75,6 +75,7 @@ Public Class BibliotecaFuncoesTests
     <Fact>
     Sub ASCII_Puro_troca_acentos_e_descarta_o_resto()
         Assert.Equal("Acao CAO n.1 ??", AFuncoes.ASCII_Puro("Ação ÇÃO" & vbCrLf & " nº1 ~ü"))
+        Assert.Equal("pagamento a vista, A VISTA", AFuncoes.ASCII_Puro("pagamento à vista, À VISTA"))
     End Sub
 
     <Fact>
@@ -152,7 +153,7 @@ Public Class BibliotecaFuncoesTests
         ' tells case apart.
         Directory.CreateDirectory("/tmp/zendaria-impressao")
         IO.File.WriteAllText("/tmp/zendaria-impressao/doc.pdf", "%PDF-1.4 teste")
-        AFuncoes.PDF_Print2("C:\tmp\zendaria-impressao\doc.html", "Impressora Teste")
+        Assert.True(AFuncoes.PDF_Print2("C:\tmp\zendaria-impressao\doc.html", "Impressora Teste"))
         Assert.True(Conector.Espera(Function() Directory.Exists(fila) AndAlso Directory.GetFiles(fila).Length > 0, 20), "nada impresso em " & fila)
         Dim impresso = Directory.GetFiles(fila).Single()
         Thread.Sleep(300)
@@ -189,6 +190,7 @@ Public Class BibliotecaFuncoesTests
         Assert.True(Validador_NumeroTelefone.IsValid("(11) 91234-5678"))
         Assert.True(Validador_NumeroTelefone.IsValid("ligar 11 1234-5678 hoje"))
         Assert.False(Validador_NumeroTelefone.IsValid("1234-567"))
+        Assert.False(Validador_NumeroTelefone.IsValid("(a definir)"))
     End Sub
 
 End Class

@@ -87,6 +87,7 @@ Public Class ModeloTests
         Assert.Equal("CEM REAIS", AFuncoes.Numero_Extenso_Moeda(100))
         Assert.Equal("MIL E UM REAIS, CINQUENTA CENTAVOS", AFuncoes.Numero_Extenso_Moeda(1001.5))
         Assert.Equal("UM MILHÃO REAIS", AFuncoes.Numero_Extenso_Moeda(1000000))
+        Assert.EndsWith(" REAIS, SETENTA E OITO CENTAVOS", AFuncoes.Numero_Extenso_Moeda(123456.78))
     End Sub
 
 End Class
