@@ -1,6 +1,7 @@
 # Sourced by test.sh and start.sh: builds the program, its tests and the stand-ins, installs the
 # schemas and the PDFView stand-in under the C: drive (/), starts Xvfb when there is no DISPLAY and
-# the service stand-in, and sets the environment every run needs.
+# the service stand-in, and sets the environment every run needs (the Windows host stand-in, its
+# opener's folder and its System32 on PATH).
 set -e
 cd "$(dirname "${BASH_SOURCE[0]}")/.."
 ROOT=$(pwd)
@@ -25,4 +26,6 @@ if ! (exec 3<>/dev/tcp/127.0.0.1/$STANDIN_PORT) 2>/dev/null; then
   for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$STANDIN_PORT) 2>/dev/null && break; sleep 0.2; done
 fi
 export LD_PRELOAD=$ROOT/out/winhost.so
+export WINHOST_OPENED=$ROOT/out/opened
+export PATH=$ROOT/stubs/win32/System32:$PATH
 set +e

@@ -13,6 +13,12 @@
  *  (b) GetPrivateProfileStringA / WritePrivateProfileStringA with Windows INI semantics.
  *      Mono's /etc/mono/config has <dllmap dll="i:kernel32.dll"> with no target, so
  *      "kernel32.dll" resolves to the process itself, where these preloaded symbols are.
+ *  (c) Opening a document with the program of its type (the shell's file association), in the
+ *      mono process only. Mono 6.8's Process.Start of a document runs the file itself: access(X_OK)
+ *      answers 0 for a regular file without an exec bit, and execve of such a file runs the opener
+ *      instead, which stands in for the mail client, PDF viewer or control panel: it copies the
+ *      file into the folder named by WINHOST_OPENED and does nothing more. Windows applets such
+ *      as timedate.cpl are empty placeholders in stubs/win32/System32, which env.sh puts on PATH.
  *
  * Calls covered: what `nm -D --undefined-only` shows mono, libmono-native.so and libgdiplus.so
  * import (open fopen stat lstat access mkdir rmdir unlink rename link symlink readlink opendir
@@ -147,7 +153,26 @@ int statx(int dirfd, const char *path, int fl, unsigned int mask, struct statx *
 { REAL(int, statx, (int, const char *, int, unsigned int, struct statx *)); MAP1(path); return real_statx(dirfd, m1, fl, mask, st); }
 #endif
 
-WRAP1(int, access, (const char *path, int m), (m1, m))
+/* (c): a regular file without an exec bit, in the mono process. */
+static int is_document(const char *path)
+{
+    struct stat st;
+    int e = errno;
+    int r = strncmp(program_invocation_short_name, "mono", 4) == 0 && stat(path, &st) == 0 &&
+            S_ISREG(st.st_mode) && !(st.st_mode & (S_IXUSR | S_IXGRP | S_IXOTH));
+    errno = e;
+    return r;
+}
+
+int access(const char *path, int m)
+{
+    REAL(int, access, (const char *, int));
+    MAP1(path);
+    int r = real_access(m1, m);
+    if (r != 0 && errno == EACCES && (m & X_OK) && is_document(m1))
+        return 0;                               /* a document "runs" through the opener */
+    return r;
+}
 int faccessat(int dirfd, const char *path, int m, int fl)
 { REAL(int, faccessat, (int, const char *, int, int)); MAP1(path); return real_faccessat(dirfd, m1, m, fl); }
 
@@ -207,6 +232,18 @@ int symlinkat(const char *path, int d, const char *to)
 WRAP1(ssize_t, readlink, (const char *path, char *buf, size_t n), (m1, buf, n))
 ssize_t readlinkat(int dirfd, const char *path, char *buf, size_t n)
 { REAL(ssize_t, readlinkat, (int, const char *, char *, size_t)); MAP1(path); return real_readlinkat(dirfd, m1, buf, n); }
+
+int execve(const char *path, char *const argv[], char *const envp[])
+{
+    REAL(int, execve, (const char *, char *const[], char *const[]));
+    MAP1(path);
+    if (!is_document(m1))
+        return real_execve(m1, argv, envp);
+    char *const opener[] = { "sh", "-c",
+        "[ -z \"$WINHOST_OPENED\" ] || { mkdir -p \"$WINHOST_OPENED\" && cp \"$1\" \"$WINHOST_OPENED/\"; }",
+        "opener", (char *)m1, NULL };
+    return real_execve("/bin/sh", opener, envp);
+}
 
 WRAP1(DIR *, opendir, (const char *path), (m1))
 WRAP1(char *, realpath, (const char *path, char *out), (m1, out))

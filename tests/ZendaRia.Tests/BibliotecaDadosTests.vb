@@ -63,6 +63,40 @@ Public Class BibliotecaDadosTests
     End Sub
 
     <Fact>
+    Sub ConectaBanco_com_o_relogio_atrasado_abre_o_painel_de_data_e_avisa()
+        Conecta()
+        Dim alteracao As New MySqlCommand("REPLACE INTO configpn (CodigoLoja, N_Terminal, Codigo, Valor) VALUES ('*', '*', 'Teste-Hora', @Valor)", BancoDados.ADOCom)
+        alteracao.Parameters.AddWithValue("@Valor", Date.Now.Ticks.ToString())
+        alteracao.ExecuteNonQuery()
+        BancoDados.ADOCom.Close()
+        Dim painel = Path.Combine(Environment.GetEnvironmentVariable("WINHOST_OPENED"), "timedate.cpl")
+        IO.File.Delete(painel)
+        Dim aviso As String = Nothing
+        Dim relogio As New Windows.Forms.Timer With {.Interval = 200}
+        AddHandler relogio.Tick, Sub()
+                                     Dim caixa = Application.OpenForms.OfType(Of Form)().FirstOrDefault(Function(f) f.Text = "Aviso")
+                                     If caixa Is Nothing Then Return
+                                     aviso = caixa.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(caixa)
+                                     caixa.Close()
+                                 End Sub
+        ' The terminal's clock 5 hours behind the server's.
+        Dim fuso = Environment.GetEnvironmentVariable("TZ")
+        Environment.SetEnvironmentVariable("TZ", "Etc/GMT+5")
+        TimeZoneInfo.ClearCachedData()
+        relogio.Start()
+        Try
+            BancoDados.ConectaBanco()
+        Finally
+            relogio.Stop()
+            Environment.SetEnvironmentVariable("TZ", fuso)
+            TimeZoneInfo.ClearCachedData()
+        End Try
+        Assert.StartsWith("A data/hora do servidor está diferente deste terminal.", aviso)
+        Assert.Equal(ConnectionState.Open, BancoDados.ADOCom.State)
+        Assert.True(Conector.Espera(Function() IO.File.Exists(painel), 10), "timedate.cpl não chegou ao abridor")
+    End Sub
+
+    <Fact>
     Sub Comando_SQL_conta_linhas_reconecta_e_engole_erros()
         Conecta()
         BancoDados.Comando_SQL("DELETE FROM configpn WHERE Codigo = 'Teste-SQL'")

@@ -81,13 +81,11 @@ Public Class BibliotecaFiscalTests
             origem.AddPage().Height = PdfSharp.Drawing.XUnit.FromPoint(800)
             origem.Save("/TESTE.pdf")
         End Using
+        Dim aberto = System.IO.Path.Combine(Environment.GetEnvironmentVariable("WINHOST_OPENED"), "TEste2.pdf")
         System.IO.File.Delete("/TEste2.pdf")
-        Try
-            Af_PDF.PDF_Teste()
-        Catch ex As ComponentModel.Win32Exception
-            ' Its last step opens the saved file with Process.Start, which Mono 6.8 refuses for a
-            ' document ("Access denied", mono/mono#17204, mended only in 6.12).
-        End Try
+        System.IO.File.Delete(aberto)
+        Af_PDF.PDF_Teste()
+        Assert.True(Conector.Espera(Function() System.IO.File.Exists(aberto), 10), "TEste2.pdf não chegou ao abridor")
         Using resultado = PdfReader.Open("/TEste2.pdf", PdfDocumentOpenMode.Import)
             Assert.Equal(2, resultado.PageCount)
             Assert.Equal(800, resultado.Pages(0).Height.Point)

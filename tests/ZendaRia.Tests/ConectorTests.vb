@@ -68,15 +68,15 @@ Public Class ConectorTests
 
     <Fact>
     Sub Pausa_mostra_LblParado_e_para_o_laco_e_retomar_o_reinicia()
-        ' On this thread only (Mono's X11 driver wants one UI thread): a timer, whose ticks the
-        ' loop's own DoEvents delivers, presses pause each time the loop has (re)started.
+        ' On this thread only (Mono's X11 driver wants one UI thread): pause is pressed each time
+        ' the loop logs that it has (re)started. No timer: Mono stops this thread's timer ticks
+        ' once another thread has run a modal message box.
         Dim f = Global.ZendaRia.My.MyProject.Forms.f_ConectorLog
         Dim vezes = Function(texto As String) Regex.Matches(f.txtLog.Text, texto).Count
-        Dim relogio As New Windows.Forms.Timer With {.Interval = 200}
-        AddHandler relogio.Tick, Sub()
-                                     If vezes("Conector Iniciado") > vezes("Conector Pausado") And Not f.LblParado.Visible Then f.cmdPausa.PerformClick()
-                                 End Sub
-        relogio.Start()
+        Dim pausa As EventHandler = Sub()
+                                        If vezes("Conector Iniciado") > vezes("Conector Pausado") And Not f.LblParado.Visible Then f.cmdPausa.PerformClick()
+                                    End Sub
+        AddHandler f.txtLog.TextChanged, pausa
         f.Show()
         Assert.True(Conector.Espera(Function()
                                         Application.DoEvents()
@@ -91,7 +91,7 @@ Public Class ConectorTests
         Assert.Equal(hora, f.LblHora.Text)
 
         f.cmdPausa.PerformClick()
-        relogio.Stop()
+        RemoveHandler f.txtLog.TextChanged, pausa
         f.Hide()
         Assert.Equal(2, vezes("Conector Iniciado"))
         Assert.Equal(2, vezes("Conector Pausado"))
@@ -124,7 +124,8 @@ Public Class ConectorTests
     <Fact>
     Sub AutoEmail_escreve_o_eml_com_os_valores_do_documento()
         Dim pastaEmail = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Email")
-        For Each eml In Directory.GetFiles(pastaEmail, "mailSend-*.eml")
+        Dim abertos = Environment.GetEnvironmentVariable("WINHOST_OPENED")
+        For Each eml In Directory.GetFiles(pastaEmail, "mailSend-*.eml").Concat(If(Directory.Exists(abertos), Directory.GetFiles(abertos, "mailSend-*.eml"), {}))
             File.Delete(eml)
         Next
         Using c As New Conector("AutoEmail=1")
@@ -137,6 +138,13 @@ Public Class ConectorTests
             Assert.Contains("Loja Exemplo Ltda emitiu em 15/12/2026", email)
             Assert.Contains("R$ " & FormatNumber(1234.5, 2, TriState.True, TriState.False, TriState.True), email)
             Assert.Contains("Chave=" & chave & "&Senha=" & New NFe_Chave(chave).Calcula_Senha, email)
+            ' Opened with the program of its type: the opener of the Windows host stand-in.
+            Dim aberto = Path.Combine(abertos, Path.GetFileName(Directory.GetFiles(pastaEmail, "mailSend-*.eml").Single()))
+            Assert.True(Conector.Espera(Function() File.Exists(aberto), 10), "o .eml não chegou ao abridor")
+            Assert.Equal(email, File.ReadAllText(aberto))
+            Dim seguinte = c.Processa("email2.xml", Conector.Envio("NFe"), "Saida/email2.xml")
+            Assert.Contains("<cStat>100</cStat>", seguinte)
+            Assert.DoesNotContain("Erro no Conector", c.LogNovo())
         End Using
     End Sub
 
