@@ -113,8 +113,9 @@ Partial Module AFuncoes
 			pStart.FileName = "C:\VeltaTia\P.Auxiliares\SumatraPDF\PDFView.exe"
 			pStart.Arguments = " """ & varArqNew & """ """ & varImpressora & """"
 			pStart.WindowStyle = ProcessWindowStyle.Hidden
-			Dim p As System.Diagnostics.Process = System.Diagnostics.Process.Start(pStart)
-			Application.DoEvents()
+			Using p As System.Diagnostics.Process = System.Diagnostics.Process.Start(pStart)
+				Application.DoEvents()
+			End Using
 			Return True
 		Catch ex As Exception
 			MsgBox("Problemas ao imprimir PDF." & vbNewLine & ex.Message & vbNewLine & varArquivoPDF, vbInformation, "Aviso")
@@ -184,10 +185,10 @@ Partial Module AFuncoes
 				Converte_Data = Microsoft.VisualBasic.Format(CDate(Texto), "dd/MM/yyyy")
 			Else
 				If IsDate(Microsoft.VisualBasic.Format(Texto, "##/##/##")) Then
-					Converte_Data = Microsoft.VisualBasic.Format(Microsoft.VisualBasic.Format(Texto, "##/##/##"), "dd/mm/yyyy")
+					Converte_Data = Microsoft.VisualBasic.Format(Microsoft.VisualBasic.Format(Texto, "##/##/##"), "dd/MM/yyyy")
 				Else
 					If IsDate(Microsoft.VisualBasic.Format(Texto, "##/##/####")) Then
-						Converte_Data = Microsoft.VisualBasic.Format(Microsoft.VisualBasic.Format(Texto, "##/##/####"), "dd/mm/yyyy")
+						Converte_Data = Microsoft.VisualBasic.Format(Microsoft.VisualBasic.Format(Texto, "##/##/####"), "dd/MM/yyyy")
 					End If
 				End If
 			End If
@@ -567,14 +568,12 @@ Partial Module AFuncoes
 	End Function
 
 	Public Sub TempoMilisec(varTempoMiliSegundos As Long, Optional varDoEvents As Boolean = False)
-		Dim varInicio As String
-		Dim varAtual As String
-		' Times are compared as HHmmssfff numbers, not as elapsed milliseconds. The loop
+		Dim varInicio As Date
+		' The elapsed time is measured, so the wait holds across a minute or midnight. The loop
 		' busy-waits on the calling thread.
-		varInicio = Format(TimeOfDay, "HHmmss") & Format(Now.Millisecond, "000")
+		varInicio = Date.Now
 		Do
-			varAtual = Format(TimeOfDay, "HHmmss") & Format(Now.Millisecond, "000")
-			If (varAtual * 1) - (varInicio * 1) > varTempoMiliSegundos Then Exit Sub
+			If (Date.Now - varInicio).TotalMilliseconds > varTempoMiliSegundos Then Exit Sub
 			If varDoEvents Then Application.DoEvents()
 		Loop
 	End Sub
@@ -600,23 +599,23 @@ Partial Module AFuncoes
 		Dim I As Integer
 		Find_Row = -1
 		For Each r As DataGridViewRow In varGrid.Rows
-			If r.Cells(varColuna).Value.ToString.Equals(varValor) Then
+			If Not IsNothing(r.Cells(varColuna).Value) AndAlso r.Cells(varColuna).Value.ToString.Equals(varValor) Then
 				Find_Row = r.Index
 				Exit Function
 			End If
 		Next
 
 		If varAcrescentaFim Then
-			varGrid.Rows.Add()
+			' The added row comes before the new-entry row of a grid that lets the user add rows.
+			Find_Row = varGrid.Rows.Add()
 			Try
 				' The new cell is made current before its value is set. Failures there are
 				' ignored.
-				varGrid.CurrentCell = varGrid.Rows.Item(varGrid.Rows.Count - 1).Cells(varColuna)
+				varGrid.CurrentCell = varGrid.Rows.Item(Find_Row).Cells(varColuna)
 			Catch ex As Exception
 
 			End Try
-			varGrid.Rows.Item(varGrid.Rows.Count - 1).Cells(varColuna).Value = varValor
-			Find_Row = varGrid.Rows.Count - 1
+			varGrid.Rows.Item(Find_Row).Cells(varColuna).Value = varValor
 
 		End If
 

@@ -53,7 +53,7 @@ Public Module Af_PDF
         xgr.DrawRectangle(xpen, rect)
 
         'desenha o texto  
-        xgr.DrawString(texto, font, XBrushes.Black, New XPoint(0, 0))
+        xgr.DrawString(texto, font, XBrushes.Black, New XPoint(0, 0), XStringFormats.TopLeft)
 
 
         'clona uma nova página de referência para criar a segunda página
@@ -66,6 +66,7 @@ Public Module Af_PDF
 
         'altera a altura da página em pontos
         pagina.Height = 500
+        xgr.Dispose()
 
         'abre um arquivo pdf para salvar
         Dim Arquivo_2 As String = "C:\TEste2.pdf"

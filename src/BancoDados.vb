@@ -62,8 +62,8 @@ Module BancoDados
     End Structure
     ''' <summary>
     ''' Returns at once when ADOCom is already open. Otherwise it opens a new connection from the
-    ''' Gestor INI values, which default to localhost and veltatia, with pooling off and varTimeOut
-    ''' in seconds. It then checks the server clock. On a MySqlException it shows a message and ends
+    ''' Gestor INI values, which default to localhost and veltatia, and the login in the BDUsuario and
+    ''' BDSenha settings of the program's .config, with pooling off and varTimeOut in seconds. It then checks the server clock. On a MySqlException it shows a message and ends
     ''' the whole application.
     ''' </summary>
     Public Sub ConectaBanco(Optional varTimeOut As Integer = 15)
@@ -76,7 +76,7 @@ Module BancoDados
         Dim varServidor, varBanco, varStr As String
         varServidor = PNet_ConfigINI("Gestor", "IPServidor", "localhost", "", False)
         varBanco = PNet_ConfigINI("Gestor", "BDCliente", "veltatia", "", False)
-        varStr = String.Format("server={0};user id={1}; password={2}; database=" & varBanco & "; pooling=false; Connect Timeout=" & varTimeOut & "; ", varServidor, "db_user", "SENHA_AQUI")
+        varStr = String.Format("server={0};user id={1}; password={2}; database=" & varBanco & "; pooling=false; Connect Timeout=" & varTimeOut & "; ", varServidor, System.Configuration.ConfigurationManager.AppSettings("BDUsuario"), System.Configuration.ConfigurationManager.AppSettings("BDSenha"))
         'Conexão com banco dados servidor
         Dim varTimeOut2 As Integer
         Dim varHoraServidor As String
@@ -159,8 +159,12 @@ Module BancoDados
         ' Stamped on every call, so a plain read also rewrites the row with today's date as eight
         ' digits, year then month then day.
         RStab2Rows("DataUsuIND") = Format(Date.Now, "yyyyMMdd")
-        RStab2Rows("Descricao") = varDescricaoCfg
-        RStab2Rows("Modulo") = varModulo
+        ' Only a code with its own description and module writes them, so a plain read keeps the
+        ' stored ones.
+        If Not IsNothing(varModulo) Then
+            RStab2Rows("Descricao") = varDescricaoCfg
+            RStab2Rows("Modulo") = varModulo
+        End If
 
         If varSET = True Then Config_VeltaTia = ValorDefault : RStab2Rows("Valor") = ValorDefault
 
@@ -220,8 +224,8 @@ Module BancoDados
 
     ''' <summary>
     ''' Runs a non-query up to three times and returns the rows affected. It reconnects with a
-    ''' 300-second timeout only when the connection is closed. Errors are swallowed, and if all
-    ''' three attempts fail the result is 0.
+    ''' 300-second timeout only when the connection is closed. If all three attempts fail, the last
+    ''' error reaches the caller.
     ''' </summary>
     Public Function Comando_SQL(ByVal varComandoSql As String) As Long
         Dim varErro As Integer = 0
@@ -232,6 +236,7 @@ Module BancoDados
                 Comando_SQL = Cmd.ExecuteNonQuery
             Catch ex As Exception
                 If ADOCom.State = ConnectionState.Closed Then ConectaBanco(300)
+                If varErro = 2 Then Throw
                 Continue For
             End Try
             Exit For

@@ -67,7 +67,6 @@ Module Downloads
                 End Try
                 Exit For
             Next
-            ' The cancelled client raises its completion event too, which sets the flag.
             Exit Function
         Else 'foi baixado
             ' The 100% progress can come before the client has written and closed the file.
@@ -106,11 +105,11 @@ Module Downloads
     End Sub
 
     ''' <summary>
-    ''' DownloadFileCompleted also fires on error or cancel, so this flag alone does not mean the
-    ''' file arrived.
+    ''' DownloadFileCompleted also fires on error or cancel, which leave the flag unset, so a file cut
+    ''' short counts as not arrived.
     ''' </summary>
-    Private Sub Downloaded()
-        varDownCompleto = True
+    Private Sub Downloaded(ByVal sender As Object, ByVal e As System.ComponentModel.AsyncCompletedEventArgs)
+        If e.Error Is Nothing And Not e.Cancelled Then varDownCompleto = True
         Application.DoEvents()
     End Sub
     Sub FTP_Upload()
@@ -179,6 +178,7 @@ Module Downloads
 
         Catch ex As Exception
 
+            _FileStream.Close()
             MessageBox.Show(ex.Message, "Upload Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         End Try

@@ -5,8 +5,8 @@
 Module FuncoesForm
     ''' <summary>
     ''' Empties the entry controls on a window and recurses into tab controls, group boxes and
-    ''' panels. varTexts gates text boxes, masked boxes and grids at window level only, and nested
-    ''' containers are always cleared in full.
+    ''' panels. varTexts, varLabels, varComboBox and varGrids gate their kinds of control at window
+    ''' level only, and nested containers are always cleared in full.
     ''' </summary>
     Public Sub LimpaForm(ByRef varForm As Form, Optional ByVal varTexts As Boolean = True, _
                          Optional ByVal varLabels As Boolean = True, Optional ByVal varComboBox As Boolean = True, _
@@ -19,7 +19,7 @@ Module FuncoesForm
             If TypeOf (varForm.Controls(i)) Is MaskedTextBox And varTexts = True Then
                 varForm.Controls(i).Text = ""
             End If
-            If TypeOf (varForm.Controls(i)) Is Label Then
+            If TypeOf (varForm.Controls(i)) Is Label And varLabels = True Then
                 ' Labels whose name starts with "L" keep their text, and every other label is
                 ' emptied. A label with an empty name is emptied too, because LSet pads the name
                 ' to a single space.
@@ -27,13 +27,13 @@ Module FuncoesForm
                     varForm.Controls(i).Text = ""
                 End If
             End If
-            If TypeOf (varForm.Controls(i)) Is ComboBox Then
+            If TypeOf (varForm.Controls(i)) Is ComboBox And varComboBox = True Then
                 Dim wComboBox As ComboBox
                 wComboBox = varForm.Controls(i)
                 ' Index -1 removes the selection but leaves the item list in place.
                 wComboBox.SelectedIndex = -1
             End If
-            If TypeOf (varForm.Controls(i)) Is DataGridView And varTexts = True Then
+            If TypeOf (varForm.Controls(i)) Is DataGridView And varGrids = True Then
                 Dim wGridView As DataGridView
                 wGridView = varForm.Controls(i)
                 ' The Rows collection of a data-bound grid cannot be cleared, so a bound grid is
@@ -268,7 +268,7 @@ Module FuncoesForm
             ' Every Skin_ routine, including each nested call, reopens this file and sets the
             ' window BackColor again. The same position always gives the same colours, so the
             ' result does not change, but the file is read once per container.
-            varSkin = New Bitmap(Image.FromFile(App_Path() & "\Skin\001.bmp"))
+            varSkin = New Bitmap(App_Path() & "\Skin\001.bmp")
             ' The width limits only the column. The rows read are 0, 50, 85 and 90, so the bitmap
             ' must be at least 91 pixels tall or GetPixel throws.
             wMaxEtapa = varSkin.Width  ' Pixels de Cores Disponiveis
@@ -432,7 +432,7 @@ Module FuncoesForm
 
             varEtapa = 41 * varPosicao + 5
 
-            varSkin = New Bitmap(Image.FromFile(App_Path() & "\Skin\001.bmp"))
+            varSkin = New Bitmap(App_Path() & "\Skin\001.bmp")
             wMaxEtapa = varSkin.Width  ' Pixels de Cores Disponiveis
 
             If varEtapa >= wMaxEtapa Then
@@ -565,7 +565,7 @@ Module FuncoesForm
 
             varEtapa = 41 * varPosicao + 5
 
-            varSkin = New Bitmap(Image.FromFile(App_Path() & "\Skin\001.bmp"))
+            varSkin = New Bitmap(App_Path() & "\Skin\001.bmp")
             wMaxEtapa = varSkin.Width  ' Pixels de Cores Disponiveis
 
             If varEtapa >= wMaxEtapa Then
@@ -692,7 +692,7 @@ Module FuncoesForm
 
             varEtapa = 41 * varPosicao + 5
 
-            varSkin = New Bitmap(Image.FromFile(App_Path() & "\Skin\001.bmp"))
+            varSkin = New Bitmap(App_Path() & "\Skin\001.bmp")
             wMaxEtapa = varSkin.Width  ' Pixels de Cores Disponiveis
 
             If varEtapa >= wMaxEtapa Then

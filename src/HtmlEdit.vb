@@ -39,6 +39,10 @@ Public Class HtmlEdit
     Private Sub HtmlEdit_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim vTexto As String = "<style type='text/css'>  p {margin: 5; font-family:'Arial'; color:black;}  </style>"
         WebBrowser1.DocumentText = "<head> " & vTexto & " </head>  <body bgcolor='#B8DBEB'>  <p>TETS </p> <p>2222</p> </body>"
+        ' DocumentText loads asynchronously: the document is there only once loading completes.
+        Do While WebBrowser1.ReadyState <> WebBrowserReadyState.Complete
+            Application.DoEvents()
+        Loop
         vTexto = "<head> " & vTexto & " </head>  <body bgcolor='#B8DBEB'>  <p></p>"
 
         Dim doc2 As mshtml.IHTMLDocument2 = TryCast(WebBrowser1.Document.DomDocument, mshtml.IHTMLDocument2)
@@ -46,6 +50,7 @@ Public Class HtmlEdit
         ' selection.
         doc2.designMode = "On"
         doc2.write(vTexto)
+        doc2.close()
     End Sub
     Private Sub cmdBold_Click(sender As Object, e As EventArgs) Handles cmdBold.Click
         WebBrowser1.Document.ExecCommand("Bold", False, Nothing)

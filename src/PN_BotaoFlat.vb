@@ -35,6 +35,7 @@ Public Class PN_BotaoFlat
         MyBase.OnMouseMove(mevent)
         If IsNothing(vPN_ImageOn) = False Then
             Dim oBitMaptemp As New Bitmap(vPN_ImageOn)
+            Dim vImagemAnterior As Image = Me.Image
             If (Me.FlatAppearance.BorderSize = 0) Then
 
                 Dim oBitMap As New Bitmap(oBitMaptemp, Me.Size.Width - 2, Me.Size.Height - 2)
@@ -43,6 +44,9 @@ Public Class PN_BotaoFlat
                 Dim oBitMap As New Bitmap(oBitMaptemp, Me.Image.Size.Width, Me.Image.Size.Height)
                 Me.Image = DirectCast(oBitMap, Image)
             End If
+            ' The copy and the replaced picture are released; PN_ImageOn and PN_ImageOff stay.
+            oBitMaptemp.Dispose()
+            If Not IsNothing(vImagemAnterior) AndAlso vImagemAnterior IsNot vPN_ImageOn AndAlso vImagemAnterior IsNot vPN_ImageOff Then vImagemAnterior.Dispose()
         End If
     End Sub
     ''' <summary>
@@ -52,6 +56,7 @@ Public Class PN_BotaoFlat
         MyBase.OnMouseLeave(e)
         If IsNothing(vPN_ImageOff) = False Then
             Dim oBitMaptemp As New Bitmap(vPN_ImageOff)
+            Dim vImagemAnterior As Image = Me.Image
             If (Me.FlatAppearance.BorderSize = 0) Then
                 Dim oBitMap As New Bitmap(oBitMaptemp, Me.Size.Width - 2, Me.Size.Height - 2)
                 Me.Image = DirectCast(oBitMap, Image)
@@ -59,6 +64,9 @@ Public Class PN_BotaoFlat
                 Dim oBitMap As New Bitmap(oBitMaptemp, Me.Image.Size.Width, Me.Image.Size.Height)
                 Me.Image = DirectCast(oBitMap, Image)
             End If
+            ' The copy and the replaced picture are released; PN_ImageOn and PN_ImageOff stay.
+            oBitMaptemp.Dispose()
+            If Not IsNothing(vImagemAnterior) AndAlso vImagemAnterior IsNot vPN_ImageOn AndAlso vImagemAnterior IsNot vPN_ImageOff Then vImagemAnterior.Dispose()
         End If
     End Sub
     ''' <summary>
@@ -76,8 +84,11 @@ Public Class PN_BotaoFlat
             Return
         End If
         Dim bmp As New Bitmap(vPN_ImageOff)
+        Dim vImagemAnterior As Image = Me.Image
         Dim newBmp As New Bitmap(bmp, Me.Width - 2, Me.Height - 2)
         Me.Image = newBmp
+        bmp.Dispose()
+        If Not IsNothing(vImagemAnterior) AndAlso vImagemAnterior IsNot vPN_ImageOn AndAlso vImagemAnterior IsNot vPN_ImageOff Then vImagemAnterior.Dispose()
     End Sub
 
     ''' <summary>

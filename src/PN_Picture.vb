@@ -92,7 +92,10 @@ Public Class PN_Picture
             Me.Image = newBitMap
         Else
             'Restaura valor principal
-            If Not IsNothing(vPN_ImageOff) Then
+            If Not IsNothing(vPN_ImageOn) And vPN_Checked Then
+                Dim newBitMap As New Bitmap(vPN_ImageOn)
+                Me.Image = newBitMap
+            ElseIf Not IsNothing(vPN_ImageOff) Then
                 Dim newBitMap As New Bitmap(vPN_ImageOff)
                 Me.Image = newBitMap
             End If
@@ -120,7 +123,10 @@ Public Class PN_Picture
         MyBase.OnMouseMove(mevent)
         If Not IsNothing(vPN_ImageOn) And Me.Enabled Then
             Dim newBitMap As New Bitmap(vPN_ImageOn)
+            Dim vImagemAnterior As Image = Me.Image
             Me.Image = newBitMap
+            ' The replaced picture is released; PN_ImageOn and PN_ImageOff stay.
+            If Not IsNothing(vImagemAnterior) AndAlso vImagemAnterior IsNot vPN_ImageOn AndAlso vImagemAnterior IsNot vPN_ImageOff Then vImagemAnterior.Dispose()
         End If
     End Sub
     Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
@@ -188,6 +194,7 @@ Public Class PN_Picture
         ' Only BottomCenter changes the layout. Every other alignment is drawn centered.
         If PN_TextAlign = ContentAlignment.BottomCenter Then flagsCell = TextFormatFlags.Bottom Or TextFormatFlags.HorizontalCenter Or TextFormatFlags.WordBreak
         TextRenderer.DrawText(e.Graphics, tmpText, tFont, cell, PN_TextColor, flagsCell)
+        tFont.Dispose()
         ' The picture is synced to the state only on the first paint. Later changes come from the
         ' property and mouse events. Disabled takes priority over checked.
         If Not varPaint Then

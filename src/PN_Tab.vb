@@ -30,14 +30,14 @@ Partial Public Class PN_Tab
     End Property
 
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
-        ' Rewrites the display rectangle the tab control asks for, widening it past the margins so
-        ' pages cover the header area.
-        If (m.Msg = TCM_ADJUSTRECT) Then
+        ' With the tabs hidden, widens the display rectangle the tab control asks for past the
+        ' margins so pages cover the header area.
+        If (m.Msg = TCM_ADJUSTRECT) And Not vMostraAbas Then
             Dim rc As RECT = CType(m.GetLParam(GetType(RECT)), RECT)
-            rc.Left = Left - Margin.Left - 1
-            rc.Right = Right + Margin.Right + 1
-            rc.Top = Top - Margin.Top - 5
-            rc.Bottom = Bottom + Margin.Bottom + 2
+            rc.Left = rc.Left - Margin.Left - 1
+            rc.Right = rc.Right + Margin.Right + 1
+            rc.Top = rc.Top - Margin.Top - 5
+            rc.Bottom = rc.Bottom + Margin.Bottom + 2
             ' Writes the changed RECT back into the message buffer before the base handler reads
             ' it.
             StructureToPtr(rc, m.LParam, True)

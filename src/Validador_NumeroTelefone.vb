@@ -2,8 +2,8 @@ Imports System.Text.RegularExpressions
 
 <CLSCompliantAttribute(False)> Module Validador_NumeroTelefone
     Public Function IsValid(ByVal varTelefone As String) As Boolean
-        Dim patternTelefone As String = "[(]?[0-9]{2}[)]?\s?9?[0-9]{4}[-]?[0-9]{4}"
-        ' IsMatch is unanchored, so text surrounding a matching number still returns True.
+        ' Anchored, so the whole text must be the number.
+        Dim patternTelefone As String = "^[(]?[0-9]{2}[)]?\s?9?[0-9]{4}[-]?[0-9]{4}$"
         Return Regex.IsMatch(varTelefone, patternTelefone)
     End Function
 End Module

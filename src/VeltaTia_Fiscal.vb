@@ -7,7 +7,7 @@ Imports System.Security.Cryptography.X509Certificates
 
 
     ''' <summary>
-    ''' Helpers that encrypt text and return the result as lowercase hex.
+    ''' Helpers that encrypt or sign text and return the result as lowercase hex.
     ''' </summary>
     Public Class Seguranca
         Public Enum enuXmlSignatureVersion
@@ -68,9 +68,10 @@ Imports System.Security.Cryptography.X509Certificates
             Else
                 Dim ENC = New System.Text.UTF8Encoding()
                 Dim data() As Byte = ENC.GetBytes(Texto)
-                ' The False argument selects PKCS#1 v1.5 padding, which is randomized, so repeated
-                ' calls give different output for the same text.
-                Dim RSACrypto As Byte() = pr_Certificado_Pra_Criptografia.Encrypt(data, False)
+                ' Signed with the certificate's private key (PKCS#1 v1.5 over SHA-256), so only its
+                ' holder can produce it, anyone with the certificate can check it, and the text may
+                ' be of any length.
+                Dim RSACrypto As Byte() = pr_Certificado_Pra_Criptografia.SignData(data, System.Security.Cryptography.HashAlgorithmName.SHA256, System.Security.Cryptography.RSASignaturePadding.Pkcs1)
 
                 Return Convert_Array_String(RSACrypto)
             End If
@@ -86,7 +87,7 @@ Imports System.Security.Cryptography.X509Certificates
             Next
             Return Texto_Convertido
         End Function
-        Private pr_Certificado_Pra_Criptografia As System.Security.Cryptography.RSACryptoServiceProvider
+        Private pr_Certificado_Pra_Criptografia As System.Security.Cryptography.RSA
         Private pr_Certificado_X509_Pessoal As System.Security.Cryptography.X509Certificates.X509Certificate2
         Private Function pr_LeCertificado(ByVal Alias_Certif_Pessoal As String) As Boolean
             ' A Nothing alias throws here, while an empty alias returns False.
@@ -104,11 +105,8 @@ Imports System.Security.Cryptography.X509Certificates
                     ' in these fields until the next successful lookup.
                     pr_Certificado_X509_Pessoal = certCollection(0)
                     ' Inicializar com os dados do Certificado
-                    ' Cria um objeto RSACryptoServiceProvider
-                    pr_Certificado_Pra_Criptografia = New System.Security.Cryptography.RSACryptoServiceProvider()
-                    ' Only the public key is copied, through its XML form, so this provider can
-                    ' encrypt but holds no private key.
-                    pr_Certificado_Pra_Criptografia.FromXmlString(pr_Certificado_X509_Pessoal.PublicKey.Key.ToXmlString(False))
+                    ' The certificate's private key, which signs; Nothing when the certificate has none.
+                    pr_Certificado_Pra_Criptografia = pr_Certificado_X509_Pessoal.GetRSAPrivateKey()
                     store.Close()
                     Return True
                 Else

@@ -105,11 +105,13 @@ Public Class c_ACBr_Cancelamento
                     ' Continue For skips the wait at the end of the loop, so this pause keeps each
                     ' failed attempt at 500 ms.
                     AFuncoes.TempoMilisec(500, True)
+                    cCancelaChave.Abort()
                     Continue For
                 Else
 
                     c_ExecutaWS.GeraLogWS("Retorno : " & Mid(_varSoapRet, 1, 50))
 
+                    cCancelaChave.Close()
                     Return True ''--sai da função
                 End If
 

@@ -105,11 +105,13 @@ Public Class c_ACBr_Consulta
                     ' Continue For skips the wait at the end of the loop, so this pause keeps each
                     ' failed attempt at 500 ms.
                     AFuncoes.TempoMilisec(500, True)
+                    cConsultaChave.Abort()
                     Continue For
                 Else
 
                     c_ExecutaWS.GeraLogWS("Retorno : " & Mid(_varSoapRet, 1, 50))
 
+                    cConsultaChave.Close()
                     Return True ''--sai da função
                 End If
 

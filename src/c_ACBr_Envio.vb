@@ -99,11 +99,13 @@ Public Class c_ACBr_Envio
                 If _varSoapRet = "" Or _varSoapRet = "<retorno></retorno>" Then ' '--erro de comunicação com ACBR
                     c_ExecutaWS.GeraLogWS("Retorno AC : 'v'")
                     AFuncoes.TempoMilisec(500, True)
+                    servicoACBr.Abort()
                     Continue For
                 Else
 
                     c_ExecutaWS.GeraLogWS("Retorno : " & Mid(_varSoapRet, 1, 50))
 
+                    servicoACBr.Close()
                     Return True ''--sai da função
                 End If
 

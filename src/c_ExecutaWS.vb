@@ -56,22 +56,24 @@ Public Class c_ExecutaWS
     Public varPrimeiroDoc = True
 
     ''' <summary>
-    ''' Any exception from the loop is logged and the whole cycle starts again, including
-    ''' VerificaArquivos, which moves unprocessed files to Ignorados. The cycle returns normally
-    ''' only when the pause label stops the loop.
+    ''' Any exception from the loop is logged and the whole cycle starts again, in the same call,
+    ''' including VerificaArquivos, which moves unprocessed files to Ignorados. The cycle returns
+    ''' normally only when the pause label stops the loop.
     ''' </summary>
     Sub ExecutaWS()
 
-        Try
-            varDestinoINI = "ACBr"
+        Do
+            Try
+                varDestinoINI = "ACBr"
 
-            Cria_Diretorios()
+                Cria_Diretorios()
 
-            If VerificaArquivos() = True Then Executa_ConsultasXML()
-        Catch ex As Exception
-            GeraLogWS("Erro no Conector" & vbCrLf & ex.ToString & vbCrLf)
-            ExecutaWS()
-        End Try
+                If VerificaArquivos() = True Then Executa_ConsultasXML()
+                Return
+            Catch ex As Exception
+                GeraLogWS("Erro no Conector" & vbCrLf & ex.ToString & vbCrLf)
+            End Try
+        Loop
     End Sub
 
     Private Sub Executa_ConsultasXML()
@@ -286,6 +288,7 @@ Public Class c_ExecutaWS
 
                 webConector.Open()
                 webConector.Recebe_Log("Auto-" & Af_PDF.varG_CNPJ, f_ConectorLog.txtLog.Text)
+                webConector.Close()
 
             End If
 
@@ -295,11 +298,12 @@ Public Class c_ExecutaWS
 
     ''' <summary>
     ''' Returns False when the file cannot be loaded or fails its schema. Other roots, including
-    ''' commands such as Fechar, Versao and Consultar, pass unchecked and leave _varTipoOperacao as
-    ''' an earlier document set it.
+    ''' commands such as Fechar, Versao and Consultar, pass unchecked and leave _varTipoOperacao
+    ''' empty, so an earlier document's operation never applies to them.
     ''' </summary>
     Private Function Valida_XML(varCaminhoXML As String) As Boolean
 
+        _varTipoOperacao = Nothing
         Try
 
             Dim varDoc = XDocument.Load(varCaminhoXML)
@@ -367,8 +371,8 @@ Public Class c_ExecutaWS
 
         'controle para evento
         If IsNothing(_varTipoOperacao) Then
-            ' Applies only before any document has set the operation. A root in the tempuri.org
-            ' namespace then also counts as Envio.
+            ' Applies when Valida_XML set no operation. A root in the tempuri.org namespace then
+            ' also counts as Envio.
             Select Case varRoot.Name.ToString.Replace("{http://tempuri.org/}", "")
                 Case "Envio"
                     _varTipoOperacao = "Envio"
@@ -479,6 +483,7 @@ Public Class c_ExecutaWS
                 Dim webConector As New ZendaRia.CalsaRex.CalsaRexSoapClient
                 webConector.Open()
                 webConector.Recebe_Log("LogEnv-" & Af_PDF.varG_CNPJ, vConteudo)
+                webConector.Close()
 
                 ' The command file is removed only after a successful upload; on failure it stays
                 ' in Processados.
@@ -923,7 +928,7 @@ Public Class c_ExecutaWS
 
         webEnvio.URLWSDL = "http://xml-service.example/RecebeXML"
 
-        webEnvio.AddJSon("Senha", "YOUR_SERVICE_PASSWORD")
+        webEnvio.AddJSon("Senha", System.Configuration.ConfigurationManager.AppSettings("SenhaMeuXML"))
         webEnvio.AddJSon("ArquivoXML", fileBase64)
         webEnvio.AddJSon("GravarDFe", "1")
         webEnvio.AddJSon("Origem", "FenteVia")
@@ -950,7 +955,9 @@ Public Class c_ExecutaWS
     ''' </summary>
     Private Function Verifica_XSD(varNomeSchema As String, varCaminhoXml As String) As Boolean
 
-        Dim myXmlSchema As XmlSchema = XmlSchema.Read(New XmlTextReader(varNomeSchema), Nothing)
+        Dim leitorSchema As New XmlTextReader(varNomeSchema)
+        Dim myXmlSchema As XmlSchema = XmlSchema.Read(leitorSchema, Nothing)
+        leitorSchema.Close()
         Dim ValidadorXML As XmlReaderSettings = New XmlReaderSettings()
         AddHandler ValidadorXML.ValidationEventHandler, AddressOf validatingReader_ValidationEventHandler
         ValidadorXML.ValidationType = ValidationType.Schema

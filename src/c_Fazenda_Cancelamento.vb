@@ -111,7 +111,7 @@ Public Class c_Fazenda_Cancelamento
     Public Function CreateWebRequest() As HttpWebRequest
         Dim varRequest As HttpWebRequest = DirectCast(WebRequest.Create("http://nfe.servidor.example/WSRecebeXML.asmx?op=CancelDocXML"), HttpWebRequest)
 
-        varRequest.Headers.Add("SOAP:Action")
+        varRequest.Headers.Add("SOAPAction", """http://tempuri.org/CancelDocXML""")
         varRequest.ContentType = "text/xml;charset=""utf-8"""
         varRequest.Accept = "text/xml"
         varRequest.Method = "POST"

@@ -99,13 +99,13 @@ Public Class c_Fazenda_ConsProt
     Private Function ExecutaWS() As Boolean
 
         ''--formata tipo de doc
+        Dim varModelo As String
         If VarTipoDoc = "NFCe" Then
             ' Only the exact text "NFCe" maps to 65; anything else, Nothing included, sends 55.
-            ' The property itself is overwritten, so afterwards VarTipoDoc reads "65" or "55", and
-            ' a repeat call without setting it again sends 55.
-            _varTipoDoc = "65"
+            ' The property keeps what the caller set, so a repeat call sends the same model.
+            varModelo = "65"
         Else
-            _varTipoDoc = "55"
+            varModelo = "55"
         End If
 
         Try
@@ -119,7 +119,7 @@ Public Class c_Fazenda_ConsProt
                                      "<soap:Body>" &
                                       "<ConsultaChaveArqXML xmlns=""http://tempuri.org/"">" &
                                        "<CNPJ>" & _varCnpj & "</CNPJ>" &
-                                       "<TipoDoc>" & _varTipoDoc & "</TipoDoc>" &
+                                       "<TipoDoc>" & varModelo & "</TipoDoc>" &
                                        "<DocNumero>" & _varDocNumero & "</DocNumero>" &
                                        "<DocSerie>" & _varDocSerie & "</DocSerie>" &
                                       "</ConsultaChaveArqXML>" &
@@ -162,7 +162,7 @@ Public Class c_Fazenda_ConsProt
         Dim varRequest As HttpWebRequest = DirectCast(WebRequest.Create("http://nfe.servidor.example/WSArquivoXML.asmx?op=ConsultaChaveArqXML"), HttpWebRequest)
 
 
-        varRequest.Headers.Add("SOAP:Action")
+        varRequest.Headers.Add("SOAPAction", """http://tempuri.org/ConsultaChaveArqXML""")
         varRequest.ContentType = "text/xml;charset=""utf-8"""
         varRequest.Accept = "text/xml"
         varRequest.Method = "POST"

@@ -116,7 +116,7 @@ Public Class c_Fazenda_Consulta
     Public Function CreateWebRequest() As HttpWebRequest
         Dim varRequest As HttpWebRequest = DirectCast(WebRequest.Create("http://nfe.servidor.example/WSRecebeXML.asmx?op=ConsultaDocXML"), HttpWebRequest)
 
-        varRequest.Headers.Add("SOAP:Action")
+        varRequest.Headers.Add("SOAPAction", """http://tempuri.org/ConsultaDocXML""")
         varRequest.ContentType = "text/xml;charset=""utf-8"""
         varRequest.Accept = "text/xml"
         varRequest.Method = "POST"

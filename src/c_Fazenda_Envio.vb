@@ -117,7 +117,7 @@ Public Class c_Fazenda_Envio
         Dim varRequest As HttpWebRequest = DirectCast(WebRequest.Create("http://nfe.servidor.example/WSRecebeXML.asmx?op=EnviaDocXML"), HttpWebRequest)
 
 
-        varRequest.Headers.Add("SOAP:Action")
+        varRequest.Headers.Add("SOAPAction", """http://tempuri.org/EnviaDocXML""")
         varRequest.ContentType = "text/xml;charset=""utf-8"""
         varRequest.Accept = "text/xml"
         varRequest.Method = "POST"

@@ -67,7 +67,7 @@ Public Class c_Migrate_Cancelamento
 
     ''' <summary>
     ''' 100 after a reply was read, 801 when the service answered with an HTTP error, 999 for any
-    ''' other failure inside ExecutaWS. Nothing resets it between calls.
+    ''' other failure. Nothing resets it between calls.
     ''' </summary>
     Public ReadOnly Property VarCodErro As Integer
         Get
@@ -95,8 +95,8 @@ Public Class c_Migrate_Cancelamento
 
     ''' <summary>
     ''' Overwrites _varXmlDoc in place, so VarXmlDoc holds the escaped text afterwards and must be
-    ''' set again before each call. A failure here returns False and leaves VarCodErro and
-    ''' VarDescErro unchanged.
+    ''' set again before each call. A failure here returns False with VarCodErro 999 and the
+    ''' message in VarDescErro.
     ''' </summary>
     Private Function EnviarRequisição() As Boolean
 
@@ -108,7 +108,7 @@ Public Class c_Migrate_Cancelamento
             '==========================
             _varXmlDoc = XElement.Parse(_varXmlDoc).ToString(SaveOptions.DisableFormatting)
 
-            _varXmlDoc = _varXmlDoc.Replace("\", "&quot;")
+            _varXmlDoc = _varXmlDoc.Replace("\", "&#92;")
             ' Runs before GeraHashMD5, so the hash sees ">" where the serializer wrote "&gt;".
             _varXmlDoc = _varXmlDoc.Replace("&gt;", ">")
 
@@ -122,14 +122,12 @@ Public Class c_Migrate_Cancelamento
 
             ' The document travels as text inside inv:Documento, so its markup is escaped: "<a>"
             ' becomes "&lt;a&gt;".
+            ' "&" goes first, so an entity already in the text arrives one level deeper: "A&lt;B"
+            ' is sent as "A&amp;lt;B" and still reads "A&lt;B" once the envelope is decoded.
+            _varXmlDoc = _varXmlDoc.Replace("&", "&amp;")
             _varXmlDoc = _varXmlDoc.Replace("<", "&lt;")
             _varXmlDoc = _varXmlDoc.Replace(">", "&gt;")
-            _varXmlDoc = _varXmlDoc.Replace("\", "&quot;") 'codificação para barra invertida, que pode ser ignorada por outro codificador
-
-            ' Pushes existing entities one level deeper. "A&amp;B" becomes "A&amp;amp;B", which
-            ' still reads "A&amp;B" once the envelope is decoded.
-            _varXmlDoc = _varXmlDoc.Replace("&amp;", "&amp;amp;")
-            _varXmlDoc = _varXmlDoc.Replace("&quot;", "&amp;quot;")
+            _varXmlDoc = _varXmlDoc.Replace("\", "&#92;") 'codificação para barra invertida, que pode ser ignorada por outro codificador
 
             Dim pk As String = "YOUR_EMP_PK"
 
@@ -141,6 +139,8 @@ Public Class c_Migrate_Cancelamento
 
         Catch ex As Exception
             'Se der merda
+            _varCodErro = 999
+            _varDescErro = ex.Message
             Return False
         End Try
 
@@ -215,7 +215,7 @@ Public Class c_Migrate_Cancelamento
                 Dim HttpWResp As WebResponse = httpWebRequest.GetResponse
                 Dim Answer As StreamReader = New StreamReader(HttpWResp.GetResponseStream)
 
-                _varSoapRet = Answer.ReadToEnd.Trim.Replace("\n", "").Replace("\t", "")
+                _varSoapRet = Answer.ReadToEnd.Trim.Replace(vbLf, "").Replace(vbTab, "")
                 _varCodErro = 100
 
                 Answer.Close()

@@ -83,7 +83,7 @@ Public Class c_Migrate_Envio
             ' Reparses and reserializes without whitespace, so the hash and the envelope both
             ' see one compact line. Malformed XML throws here and the method returns False.
             VarXmlDoc = XElement.Parse(VarXmlDoc).ToString(SaveOptions.DisableFormatting)
-            VarXmlDoc = VarXmlDoc.Replace("\", "&quot;")
+            VarXmlDoc = VarXmlDoc.Replace("\", "&#92;")
             VarXmlDoc = VarXmlDoc.Replace("&gt;", ">")
 
             'Pega o hashgerado pela chave do cliente configurada + a requisição
@@ -92,15 +92,12 @@ Public Class c_Migrate_Envio
             VarXmlDoc = VarXmlDoc.Replace("(?ism)(?<=>)[^a-z|0-9]*(?=<)", "")
 
             ' Escapes the markup so the whole document travels as text inside inv:Documento
-            ' instead of as child elements.
+            ' instead of as child elements. "&" goes first, so every entity already in the text
+            ' is escaped again, e.g. "&lt;" becomes "&amp;lt;".
+            VarXmlDoc = VarXmlDoc.Replace("&", "&amp;")
             VarXmlDoc = VarXmlDoc.Replace("<", "&lt;")
             VarXmlDoc = VarXmlDoc.Replace(">", "&gt;")
-            VarXmlDoc = VarXmlDoc.Replace("\", "&quot;")
-            ' Runs after the < and > replacements, so the new "&lt;" and "&gt;" are left
-            ' alone. Only "&amp;" already in the text is escaped again, e.g. "&amp;" becomes
-            ' "&amp;amp;".
-            VarXmlDoc = VarXmlDoc.Replace("&amp;", "&amp;amp;")
-            VarXmlDoc = VarXmlDoc.Replace("&quot;", "&amp;quot;")
+            VarXmlDoc = VarXmlDoc.Replace("\", "&#92;")
 
 
             'Monta e configura o soap que vai ser enviado ao serviço
@@ -193,8 +190,8 @@ Public Class c_Migrate_Envio
                 Dim tr As StreamReader = New StreamReader(iwr.GetResponseStream())
 
                 _varSoapRet = tr.ReadToEnd().Trim()
-                _varSoapRet = _varSoapRet.Replace("\n", "")
-                _varSoapRet = _varSoapRet.Replace("\t", "")
+                _varSoapRet = _varSoapRet.Replace(vbLf, "")
+                _varSoapRet = _varSoapRet.Replace(vbTab, "")
 
                 ' Code 100 marks a reply read without an HTTP error.
                 _varCodErro = 100

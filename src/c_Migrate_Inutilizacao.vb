@@ -99,7 +99,7 @@ Public Class c_Migrate_Inutilizacao
             '==========================
             _varXmlDoc = XElement.Parse(_varXmlDoc).ToString(SaveOptions.DisableFormatting)
 
-            _varXmlDoc = _varXmlDoc.Replace("\", "&quot;")
+            _varXmlDoc = _varXmlDoc.Replace("\", "&#92;")
             ' Runs before GeraHashMD5, so the hash sees ">" where the serializer wrote "&gt;".
             _varXmlDoc = _varXmlDoc.Replace("&gt;", ">")
 
@@ -113,14 +113,12 @@ Public Class c_Migrate_Inutilizacao
 
             ' The document travels as text inside inv:Documento, so its markup is escaped: "<a>"
             ' becomes "&lt;a&gt;".
+            ' "&" goes first, so an entity already in the text arrives one level deeper: "A&lt;B"
+            ' is sent as "A&amp;lt;B" and still reads "A&lt;B" once the envelope is decoded.
+            _varXmlDoc = _varXmlDoc.Replace("&", "&amp;")
             _varXmlDoc = _varXmlDoc.Replace("<", "&lt;")
             _varXmlDoc = _varXmlDoc.Replace(">", "&gt;")
-            _varXmlDoc = _varXmlDoc.Replace("\", "&quot;") 'codificação para barra invertida, que pode ser ignorada por outro codificador
-
-            ' Pushes existing entities one level deeper. "A&amp;B" becomes "A&amp;amp;B", which
-            ' still reads "A&amp;B" once the envelope is decoded.
-            _varXmlDoc = _varXmlDoc.Replace("&amp;", "&amp;amp;")
-            _varXmlDoc = _varXmlDoc.Replace("&quot;", "&amp;quot;")
+            _varXmlDoc = _varXmlDoc.Replace("\", "&#92;") 'codificação para barra invertida, que pode ser ignorada por outro codificador
 
             Dim pk As String = "YOUR_EMP_PK"
 
@@ -201,7 +199,7 @@ Public Class c_Migrate_Inutilizacao
                 Dim HttpWResp As WebResponse = httpWebRequest.GetResponse
                 Dim Answer As StreamReader = New StreamReader(HttpWResp.GetResponseStream)
 
-                _varSoapRet = Answer.ReadToEnd.Trim.Replace("\n", "").Replace("\t", "")
+                _varSoapRet = Answer.ReadToEnd.Trim.Replace(vbLf, "").Replace(vbTab, "")
                 _varCodErro = 100
 
                 Answer.Close()

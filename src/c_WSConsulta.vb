@@ -77,7 +77,7 @@ Public Class c_WSConsulta
 
         ''' <summary>
         ''' 100 after a reply was read, 801 when the service answered with an HTTP error, 999 for
-        ''' any other failure inside ExecutaWS. Nothing resets it between calls.
+        ''' any other failure. Nothing resets it between calls.
         ''' </summary>
         Public ReadOnly Property VarCodErro As Integer
             Get
@@ -106,7 +106,7 @@ Public Class c_WSConsulta
 
     ''' <summary>
     ''' Overwrites _varXmlDoc and _varXmlParametros in place, so both must be set again before each
-    ''' call. A failure here returns False and leaves VarCodErro and VarDescErro unchanged.
+    ''' call. A failure here returns False with VarCodErro 999 and the message in VarDescErro.
     ''' </summary>
     Private Function EnviarRequisição() As Boolean
 
@@ -118,10 +118,10 @@ Public Class c_WSConsulta
             ' throw, and the call returns False even when the document is valid.
             _varXmlParametros = XElement.Parse(_varXmlParametros).ToString(SaveOptions.DisableFormatting)
 
-            _varXmlDoc = _varXmlDoc.Replace("\", "&quot;")
+            _varXmlDoc = _varXmlDoc.Replace("\", "&#92;")
             ' Runs before GeraHashMD5, so the hash sees ">" where the serializer wrote "&gt;".
             _varXmlDoc = _varXmlDoc.Replace("&gt;", ">")
-            _varXmlParametros = _varXmlParametros.Replace("\", "&quot;")
+            _varXmlParametros = _varXmlParametros.Replace("\", "&#92;")
             _varXmlParametros = _varXmlParametros.Replace("&gt;", ">")
 
             'Gera HASH
@@ -135,18 +135,16 @@ Public Class c_WSConsulta
 
             ' Both blocks travel as text inside their elements, so their markup is escaped: "<a>"
             ' becomes "&lt;a&gt;".
+            ' "&" goes first, so an entity already in the text arrives one level deeper: "A&lt;B"
+            ' is sent as "A&amp;lt;B" and still reads "A&lt;B" once the envelope is decoded.
+            _varXmlDoc = _varXmlDoc.Replace("&", "&amp;")
             _varXmlDoc = _varXmlDoc.Replace("<", "&lt;")
             _varXmlDoc = _varXmlDoc.Replace(">", "&gt;")
-            _varXmlDoc = _varXmlDoc.Replace("\", "&quot") 'codificação para barra invertida, que pode ser ignorada por outro codificador
+            _varXmlDoc = _varXmlDoc.Replace("\", "&#92;") 'codificação para barra invertida, que pode ser ignorada por outro codificador
+            _varXmlParametros = _varXmlParametros.Replace("&", "&amp;")
             _varXmlParametros = _varXmlParametros.Replace("<", "&lt;")
             _varXmlParametros = _varXmlParametros.Replace(">", "&gt;")
-            _varXmlParametros = _varXmlParametros.Replace("\", "&quot;")
-            ' Pushes existing entities one level deeper. "A&amp;B" becomes "A&amp;amp;B", which
-            ' still reads "A&amp;B" once the envelope is decoded.
-            _varXmlDoc = _varXmlDoc.Replace("&amp;", "&amp;amp;")
-            _varXmlParametros = _varXmlParametros.Replace("&amp;", "&amp;amp;")
-            _varXmlDoc = _varXmlDoc.Replace("&quot;", "&amp;quot;")
-            _varXmlParametros = _varXmlParametros.Replace("&quot;", "&amp;quot;")
+            _varXmlParametros = _varXmlParametros.Replace("\", "&#92;")
 
             Dim pk As String = "YOUR_EMP_PK"
 
@@ -158,6 +156,8 @@ Public Class c_WSConsulta
 
         Catch ex As Exception
             'Se der merda
+            _varCodErro = 999
+            _varDescErro = ex.Message
             Return False
         End Try
 
@@ -234,7 +234,7 @@ Public Class c_WSConsulta
                 Dim HttpWResp As WebResponse = httpWebRequest.GetResponse
                 Dim Answer As StreamReader = New StreamReader(HttpWResp.GetResponseStream)
 
-                _varSoapRet = Answer.ReadToEnd.Trim.Replace("\n", "").Replace("\t", "")
+                _varSoapRet = Answer.ReadToEnd.Trim.Replace(vbLf, "").Replace(vbTab, "")
                 _varCodErro = 100
 
                 Answer.Close()

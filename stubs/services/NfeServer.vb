@@ -1,7 +1,8 @@
 ' NfeServer.vb — part of StandIn.exe: the stand-in for the maker's authorizer at
 ' http://nfe.servidor.example (a plain authorizer in front of SEFAZ, which is not rebuilt), and for
 ' the NFC-e PDF downloads at http://nfce-downloads.example/fiscal/<key>.pdf.
-' SOAP 1.1, namespace http://tempuri.org/, over one store (STANDIN_DIR/nfe):
+' SOAP 1.1, namespace http://tempuri.org/, routed as ASMX does (the SOAPAction header must name the
+' operation in the body), over one store (STANDIN_DIR/nfe):
 '   CalsaRex (any path): EnviaDocXMLPNACBr, ConsultaNFe_Chave, CancelaNFe_Chave, DFe_XML, Recebe_Log
 '   WSRecebeXML.asmx:    EnviaDocXML, EnviaDocXMLBHACBr, ConsultaDocXML, CancelDocXML, HelloWorld
 '   WSArquivoXML.asmx:   ConsultaChaveArqXML
@@ -44,7 +45,7 @@ Public Module NfeServer
 
         Dim name = op.Name.LocalName
         Dim action = req.Header("SOAPAction").Trim(""""c)
-        If action <> "" AndAlso action <> Tempuri & name Then
+        If action <> Tempuri & name Then
             Return Fault(soapNs.NamespaceName, "soap:Client", "SOAPAction '" & action & "' nao confere com a operacao " & name)
         End If
         If Not ops.Any(Function(o) o.Split(":"c)(0) = name) Then

@@ -44,6 +44,13 @@ Public Class BibliotecaControlesTests
         Assert.Equal(-1, AFuncoes.Find_Row(g, "Codigo", "3"))
         Assert.Equal(2, AFuncoes.Find_Row(g, "Codigo", "3", True))
         Assert.Equal("3", g.Rows(2).Cells("Codigo").Value)
+        ' A grid that lets the user add rows ends in an empty new-entry row.
+        Dim aberta As New DataGridView
+        aberta.Columns.Add("Codigo", "Codigo")
+        aberta.Rows.Add("1")
+        Assert.Equal(-1, AFuncoes.Find_Row(aberta, "Codigo", "2"))
+        Assert.Equal(1, AFuncoes.Find_Row(aberta, "Codigo", "2", True))
+        Assert.Equal("2", aberta.Rows(1).Cells("Codigo").Value)
     End Sub
 
     <Fact>
@@ -97,7 +104,7 @@ Public Class BibliotecaControlesTests
             pagina.Controls.Add(naPagina)
             tab.TabPages.Add(pagina)
             f.Controls.AddRange({texto, mascara, rotulo, valor, combo, g, grupo, painel, barra, tab})
-            FuncoesForm.LimpaForm(f, varTexts:=False)
+            FuncoesForm.LimpaForm(f, varTexts:=False, varGrids:=False)
             Assert.Equal("x", texto.Text)
             Assert.Equal(1, g.Rows.Count)
             FuncoesForm.LimpaForm(f)
@@ -192,6 +199,9 @@ Public Class BibliotecaControlesTests
             f.Show()
             Dispara(botao, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 5, 5, 0))
             Assert.Equal(New Size(98, 38), botao.Image.Size)
+            Dim anterior = botao.Image
+            Dispara(botao, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 6, 5, 0))
+            Assert.Throws(Of ArgumentException)(Function() anterior.Width)
             Assert.Equal(Color.Red.ToArgb(), Centro(botao.Image).ToArgb())
             Dispara(botao, "OnMouseLeave", EventArgs.Empty)
             Assert.Equal(Color.Blue.ToArgb(), Centro(botao.Image).ToArgb())
@@ -229,7 +239,9 @@ Public Class BibliotecaControlesTests
             p.Size = New Size(30, 30)
             Assert.Equal(Color.Blue.ToArgb(), Centro(p.Image).ToArgb())
             p.PN_Checked = False
+            Dim anterior = p.Image
             Dispara(p, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 1, 1, 0))
+            Assert.Throws(Of ArgumentException)(Function() anterior.Width)
             Assert.Equal(Color.Red.ToArgb(), Centro(p.Image).ToArgb())
             Dispara(p, "OnMouseLeave", EventArgs.Empty)
             Assert.Equal(Color.Blue.ToArgb(), Centro(p.Image).ToArgb())
@@ -256,14 +268,18 @@ Public Class BibliotecaControlesTests
             t.PN_MostraAbas = True
             Assert.Equal(New Size(20, 20), t.ItemSize)
             Dim r = Runtime.InteropServices.Marshal.AllocHGlobal(16)
+            Dim ajusta = Function() As Integer()
+                             ' The rectangle asked for, in the control's own coordinates.
+                             For i = 0 To 3
+                                 Runtime.InteropServices.Marshal.WriteInt32(r, i * 4, {0, 0, 200, 100}(i))
+                             Next
+                             Dispara(t, "WndProc", Message.Create(t.Handle, &H1328, IntPtr.Zero, r))
+                             Return Enumerable.Range(0, 4).Select(Function(i) Runtime.InteropServices.Marshal.ReadInt32(r, i * 4)).ToArray()
+                         End Function
             Try
-                For i = 0 To 3
-                    Runtime.InteropServices.Marshal.WriteInt32(r, i * 4, 0)
-                Next
-                Dim m = Message.Create(t.Handle, &H1328, IntPtr.Zero, r)
-                Dispara(t, "WndProc", m)
-                Assert.Equal({10 - 3 - 1, 20 - 3 - 5, 210 + 3 + 1, 120 + 3 + 2},
-                             Enumerable.Range(0, 4).Select(Function(i) Runtime.InteropServices.Marshal.ReadInt32(r, i * 4)).ToArray())
+                Assert.Equal({0, 0, 200, 100}, ajusta())
+                t.PN_MostraAbas = False
+                Assert.Equal({0 - 3 - 1, 0 - 3 - 5, 200 + 3 + 1, 100 + 3 + 2}, ajusta())
             Finally
                 Runtime.InteropServices.Marshal.FreeHGlobal(r)
             End Try

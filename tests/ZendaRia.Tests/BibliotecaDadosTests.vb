@@ -97,18 +97,18 @@ Public Class BibliotecaDadosTests
     End Sub
 
     <Fact>
-    Sub Comando_SQL_conta_linhas_reconecta_e_engole_erros()
+    Sub Comando_SQL_conta_linhas_reconecta_e_devolve_o_erro()
         Conecta()
         BancoDados.Comando_SQL("DELETE FROM configpn WHERE Codigo = 'Teste-SQL'")
         Assert.Equal(1L, BancoDados.Comando_SQL("INSERT INTO configpn (CodigoLoja, N_Terminal, Codigo, Valor) VALUES ('*', '*', 'Teste-SQL', '1')"))
-        Assert.Equal(0L, BancoDados.Comando_SQL("UPDATE tabela_que_nao_existe SET a = 1"))
+        Assert.Throws(Of MySqlException)(Function() BancoDados.Comando_SQL("UPDATE tabela_que_nao_existe SET a = 1"))
         BancoDados.ADOCom.Close()
         Assert.Equal(1L, BancoDados.Comando_SQL("DELETE FROM configpn WHERE Codigo = 'Teste-SQL'"))
         Assert.Equal(ConnectionState.Open, BancoDados.ADOCom.State)
     End Sub
 
     <Fact>
-    Sub Web_Down_baixa_e_apaga_o_arquivo_sem_resposta()
+    Sub Web_Down_baixa_e_apaga_o_arquivo_sem_resposta_ou_cortado()
         If Directory.Exists(Pasta & "Down") Then Directory.Delete(Pasta & "Down", True)
         Dim endereco = "http://cep.republicavirtual.com.br/web_cep.php?cep=20040020&formato=xml"
         Assert.True(Downloads.Web_Down(endereco, "C:\VeltaTia\TesteBiblioteca\Down\cep.xml"))
@@ -123,6 +123,25 @@ Public Class BibliotecaDadosTests
             Dim porta = CType(mudo.LocalEndpoint, IPEndPoint).Port
             Assert.False(Downloads.Web_Down("http://127.0.0.1:" & porta & "/nfce.pdf", "C:\VeltaTia\TesteBiblioteca\Down\nfce.pdf"))
             Assert.False(IO.File.Exists(Pasta & "Down/nfce.pdf"))
+            ' A reply that fails after its first 100 bytes have been written (a broken chunk).
+            Dim servidor As New TcpListener(IPAddress.Loopback, 0)
+            servidor.Start()
+            porta = CType(servidor.LocalEndpoint, IPEndPoint).Port
+            Dim corta = Tasks.Task.Run(Sub()
+                                           Using c = servidor.AcceptTcpClient(), s = c.GetStream()
+                                               Dim r As New StreamReader(s)
+                                               Do Until r.ReadLine() = ""
+                                               Loop
+                                               For Each parte In {"HTTP/1.1 200 OK" & vbCrLf & "Transfer-Encoding: chunked" & vbCrLf & vbCrLf & "64" & vbCrLf & New String("x"c, 100) & vbCrLf, "ZZ" & vbCrLf}
+                                                   s.Write(Text.Encoding.ASCII.GetBytes(parte), 0, parte.Length)
+                                                   Thread.Sleep(1000)
+                                               Next
+                                           End Using
+                                       End Sub)
+            Assert.False(Downloads.Web_Down("http://127.0.0.1:" & porta & "/cortado.pdf", "C:\VeltaTia\TesteBiblioteca\Down\cortado.pdf"))
+            Assert.False(IO.File.Exists(Pasta & "Down/cortado.pdf"))
+            Assert.True(corta.Wait(1000))
+            servidor.Stop()
         Finally
             mudo.Stop()
         End Try

@@ -45,7 +45,11 @@ Public Class BibliotecaFiscalTests
         Directory.CreateDirectory(pasta)
         Sh("openssl req -x509 -newkey rsa:2048 -nodes -days 2 -subj '/CN=" & nome & "' -keyout c.key -out c.crt 2>/dev/null && " &
            "openssl pkcs12 -export -inkey c.key -in c.crt -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1 -passout pass:teste -out c.pfx", pasta)
-        Dim cert As New X509Certificate2(Path.Combine(pasta, "c.pfx"), "teste", X509KeyStorageFlags.Exportable Or X509KeyStorageFlags.PersistKeySet)
+        Dim cert As New X509Certificate2(Path.Combine(pasta, "c.pfx"), "teste")
+        ' Mono keeps the private keys of stored certificates in its key-pair folder; certmgr puts the PFX's there.
+        Dim pares = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "keypairs")
+        Dim antes = If(Directory.Exists(pares), Directory.GetFiles(pares), {})
+        Sh("certmgr -importKey -c -p teste My c.pfx >/dev/null", pasta)
         ' Mono validates against the Root store and the hashed folder new-certs/Trust (as cert-sync fills it).
         Dim confianca = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "new-certs", "Trust",
                                      Sh("openssl x509 -in c.crt -noout -subject_hash", pasta) & ".0")
@@ -57,10 +61,13 @@ Public Class BibliotecaFiscalTests
             l.Add(cert)
         Next
         Try
-            Dim assinatura = s.Obter_Assinatura_RSA("texto assinado", nome)
-            Assert.Equal(512, assinatura.Length)
-            Dim texto = CType(cert.PrivateKey, RSACryptoServiceProvider).Decrypt(Bytes(assinatura), False)
-            Assert.Equal("texto assinado", Text.Encoding.UTF8.GetString(texto))
+            ' Signed with the private key: the certificate's public key checks it, whatever the length.
+            Dim publica = cert.GetRSAPublicKey()
+            For Each texto In {"texto assinado", New String("x"c, 1000)}
+                Dim assinatura = s.Obter_Assinatura_RSA(texto, nome)
+                Assert.Equal(512, assinatura.Length)
+                Assert.True(publica.VerifyData(Text.Encoding.UTF8.GetBytes(texto), Bytes(assinatura), HashAlgorithmName.SHA256, RSASignaturePadding.Pkcs1))
+            Next
             Assert.Equal("", s.Obter_Assinatura_RSA("texto", ""))
             Assert.Equal("", s.Obter_Assinatura_RSA("texto", "Certificado Que Nao Existe"))
         Finally
@@ -69,6 +76,9 @@ Public Class BibliotecaFiscalTests
                 l.Close()
             Next
             System.IO.File.Delete(confianca)
+            For Each par In Directory.GetFiles(pares).Except(antes)
+                System.IO.File.Delete(par)
+            Next
         End Try
     End Sub
 

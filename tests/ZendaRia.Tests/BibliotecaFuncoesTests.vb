@@ -123,6 +123,14 @@ Public Class BibliotecaFuncoesTests
     End Sub
 
     <Fact>
+    Sub TempoMilisec_espera_o_tempo_pedido_na_virada_do_minuto()
+        Assert.True(Conector.Espera(Function() Date.Now.Second = 59 AndAlso Date.Now.Millisecond < 500, 62))
+        Dim inicio = Date.Now
+        AFuncoes.TempoMilisec(1000)
+        Assert.InRange((Date.Now - inicio).TotalMilliseconds, 1000, 3000)
+    End Sub
+
+    <Fact>
     Sub MKDirSub_cria_os_niveis_e_para_no_que_falha()
         Directory.CreateDirectory(Pasta)
         If Directory.Exists(Pasta & "a") Then Directory.Delete(Pasta & "a", True)
@@ -186,9 +194,9 @@ Public Class BibliotecaFuncoesTests
     End Sub
 
     <Fact>
-    Sub Validador_NumeroTelefone_acha_o_numero_no_texto()
+    Sub Validador_NumeroTelefone_aceita_so_o_numero()
         Assert.True(Validador_NumeroTelefone.IsValid("(11) 91234-5678"))
-        Assert.True(Validador_NumeroTelefone.IsValid("ligar 11 1234-5678 hoje"))
+        Assert.False(Validador_NumeroTelefone.IsValid("ligar 11 1234-5678 hoje"))
         Assert.False(Validador_NumeroTelefone.IsValid("1234-567"))
         Assert.False(Validador_NumeroTelefone.IsValid("(a definir)"))
     End Sub

@@ -25,7 +25,13 @@ Public Class BibliotecaServicosTests
     Shared Function Evento(chave As String, descricao As String, Optional extra As String = "") As String
         Return "<EnvioEvento><ModeloDocumento>NFe</ModeloDocumento><Versao>4.00</Versao>" & extra & "<Evento><CNPJ_emit>" & Cnpj &
                "</CNPJ_emit><DocChaAcesso>" & chave & "</DocChaAcesso><EveDesc>" & descricao & "</EveDesc>" &
-               "<EvexJust>Teste da biblioteca de servicos</EvexJust><EvexCorrecao>Correcao do endereco do destinatario</EvexCorrecao></Evento></EnvioEvento>"
+               "<EvexJust>Teste da biblioteca de servicos &lt;1&gt;</EvexJust><EvexCorrecao>Correcao do endereco: Rua A\B n &lt; 10</EvexCorrecao></Evento></EnvioEvento>"
+    End Function
+
+    ''' <summary>The last document with that root that the Invoicy stand-in received.</summary>
+    Shared Function Recebido(raiz As String) As String
+        Dim pasta = Path.Combine(Environment.GetEnvironmentVariable("STANDIN_DIR"), "invoicy", "documentos")
+        Return IO.File.ReadAllText(Directory.GetFiles(pasta, "*-" & raiz & ".xml").Max())
     End Function
 
     ''' <summary>The Documento that Invoicy carries in the CDATA section of its reply.</summary>
@@ -47,8 +53,10 @@ Public Class BibliotecaServicosTests
         Assert.Equal("100", cXML.Get_InnerText(consulta.VarSoapRet, "cStat"))
 
         Dim protocolo As New c_Fazenda_ConsProt With {.VarCnpj = Cnpj, .VarTipoDoc = "NFCe", .VarDocNumero = n, .VarDocSerie = "1"}
-        Assert.True(protocolo.ConsultaProtXml(), protocolo.VarDescErro)
-        Assert.Equal(chave, cXML.Get_InnerText(protocolo.VarSoapRet, "chNFe"))
+        For vez = 1 To 2
+            Assert.True(protocolo.ConsultaProtXml(), protocolo.VarDescErro)
+            Assert.Equal(chave, cXML.Get_InnerText(protocolo.VarSoapRet, "chNFe"))
+        Next
         Assert.Equal(cXML.Get_InnerText(envia.VarSoapRet, "nProt"), cXML.Get_InnerText(protocolo.VarSoapRet, "nProt"))
 
         Dim cancela As New c_Fazenda_Cancelamento With {.VarXmlDoc = Evento(chave, "Cancelamento")}
@@ -64,7 +72,7 @@ Public Class BibliotecaServicosTests
         Assert.Null(envia.VarSoapRet)
         Dim protocolo As New c_Fazenda_ConsProt With {.VarCnpj = Cnpj, .VarTipoDoc = "NFe", .VarDocNumero = "999999999", .VarDocSerie = "7"}
         Assert.True(protocolo.ConsultaProtXml())
-        Assert.Equal("55", protocolo.VarTipoDoc)
+        Assert.Equal("NFe", protocolo.VarTipoDoc)
         Assert.Equal("217", cXML.Get_InnerText(protocolo.VarSoapRet, "cStat"))
     End Sub
 
@@ -82,15 +90,19 @@ Public Class BibliotecaServicosTests
 
     <Fact>
     Sub Migrate_carta_consulta_cancela_e_inutiliza()
-        Dim autoriza As New c_Migrate_Envio With {.VarAmbiente = "2", .VarChaveCliente = "cliente-teste", .VarXmlDoc = Envio(Numero(), "NFe")}
+        ' Texts with "<" and "\", which must reach the service as written.
+        Dim autoriza As New c_Migrate_Envio With {.VarAmbiente = "2", .VarChaveCliente = "cliente-teste",
+            .VarXmlDoc = Envio(Numero(), "NFe").Replace("Loja Exemplo Ltda", "Loja A\B &lt;Matriz&gt;")}
         Assert.True(autoriza.EnviaNotaXml(), autoriza.VarDescErro)
         Dim chave = Situacao(autoriza.VarSoapRet, "DocChaAcesso")
         Assert.Equal(44, chave.Length)
+        Assert.Contains("<xNome>Loja A\B &lt;Matriz&gt;</xNome>", Recebido("Envio"))
 
         Dim carta As New c_Migrate_CartaCorrecao With {.VarAmbiente = "2", .VarChaveCliente = "cliente-teste", .VarXmlDoc = Evento(chave, "Carta de Correcao")}
         Assert.True(carta.CartaCorrecaoXML(), carta.VarDescErro)
         Assert.Equal(100, carta.VarCodErro)
         Assert.Equal("135", Situacao(carta.VarSoapRet))
+        Assert.Contains("Rua A\B n &lt; 10", Recebido("EnvioEvento"))
 
         Dim consulta As New c_WSConsulta With {.VarAmbiente = "1", .VarChaveCliente = "cliente-teste",
             .VarXmlDoc = "<Consulta><DocChaAcesso>" & chave & "</DocChaAcesso></Consulta>", .VarXmlParametros = "<Parametros><XML>S</XML></Parametros>"}
@@ -105,7 +117,7 @@ Public Class BibliotecaServicosTests
 
         Dim n = Numero()
         Dim inutiliza As New c_Migrate_Inutilizacao With {.VarXmlDoc = "<Inutilizacao><CNPJ_emit>" & Cnpj & "</CNPJ_emit><cUF>35</cUF><mod>55</mod>" &
-            "<serie>9</serie><nNFIni>" & n & "</nNFIni><nNFFin>" & n & "</nNFFin><tpAmb>2</tpAmb><xJust>Numeracao pulada no teste</xJust></Inutilizacao>"}
+            "<serie>9</serie><nNFIni>" & n & "</nNFIni><nNFFin>" & n & "</nNFFin><tpAmb>2</tpAmb><xJust>Numeracao pulada no teste &lt;2&gt;</xJust></Inutilizacao>"}
         Assert.True(inutiliza.InutilizacaoXML(), inutiliza.VarDescErro)
         Assert.Equal("102", Situacao(inutiliza.VarSoapRet))
     End Sub
@@ -117,7 +129,7 @@ Public Class BibliotecaServicosTests
         Assert.Equal(999, cancela.VarCodErro)
         Dim consulta As New c_WSConsulta With {.VarAmbiente = "2", .VarXmlDoc = "<Consulta/>", .VarXmlParametros = "<Parametros>"}
         Assert.False(consulta.ConsultaResumoXML())
-        Assert.Equal(0, consulta.VarCodErro)
+        Assert.Equal(999, consulta.VarCodErro)
     End Sub
 
 End Class

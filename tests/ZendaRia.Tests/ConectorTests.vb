@@ -215,10 +215,16 @@ Public Class ConectorTests
     Sub LogEnviar_envia_o_log_do_mes()
         Dim inicio = Date.Now
         Using c As New Conector()
+            ' After an Envio, whose operation must not carry over to the command.
+            Autoriza(c, "NFCe")
             Conector.Solta("logenviar.xml", "<LogEnviar/>")
             Assert.True(Conector.Espera(Function() c.LogNovo().Contains("Log enviar.")))
             Assert.True(Conector.Espera(Function() Recebido("nfe", "Log enviar.", inicio) AndAlso Recebido("nfe", "LogEnv-", inicio)))
             Assert.True(Conector.Espera(Function() Not File.Exists(Pasta & "Entrada/Processados/logenviar.xml")))
+            Conector.Solta("versao2.xml", "<Versao/>")
+            Assert.True(Conector.Espera(Function() c.LogNovo().Contains("Versão do Conector")))
+            Assert.DoesNotContain("[XML de envio - logenviar.xml]", c.LogNovo())
+            Assert.DoesNotContain("Erro no Conector", c.LogNovo())
         End Using
     End Sub
 
