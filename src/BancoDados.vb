@@ -63,7 +63,8 @@ Module BancoDados
     ''' <summary>
     ''' Returns at once when ADOCom is already open. Otherwise it opens a new connection from the
     ''' Gestor INI values, which default to localhost and veltatia, and the login in the BDUsuario and
-    ''' BDSenha settings of the program's .config, with pooling off and varTimeOut in seconds. It then checks the server clock. On a MySqlException it shows a message and ends
+    ''' BDSenha settings of the program's .config, with pooling off and varTimeOut in seconds. It
+    ''' then checks the server clock. On a MySqlException it shows a message and ends
     ''' the whole application.
     ''' </summary>
     Public Sub ConectaBanco(Optional varTimeOut As Integer = 15)

@@ -44,9 +44,8 @@ Public Class PN_BotaoFlat
                 Dim oBitMap As New Bitmap(oBitMaptemp, Me.Image.Size.Width, Me.Image.Size.Height)
                 Me.Image = DirectCast(oBitMap, Image)
             End If
-            ' The copy and the replaced picture are released; PN_ImageOn and PN_ImageOff stay.
             oBitMaptemp.Dispose()
-            If Not IsNothing(vImagemAnterior) AndAlso vImagemAnterior IsNot vPN_ImageOn AndAlso vImagemAnterior IsNot vPN_ImageOff Then vImagemAnterior.Dispose()
+            LiberaImagem(vImagemAnterior)
         End If
     End Sub
     ''' <summary>
@@ -64,9 +63,8 @@ Public Class PN_BotaoFlat
                 Dim oBitMap As New Bitmap(oBitMaptemp, Me.Image.Size.Width, Me.Image.Size.Height)
                 Me.Image = DirectCast(oBitMap, Image)
             End If
-            ' The copy and the replaced picture are released; PN_ImageOn and PN_ImageOff stay.
             oBitMaptemp.Dispose()
-            If Not IsNothing(vImagemAnterior) AndAlso vImagemAnterior IsNot vPN_ImageOn AndAlso vImagemAnterior IsNot vPN_ImageOff Then vImagemAnterior.Dispose()
+            LiberaImagem(vImagemAnterior)
         End If
     End Sub
     ''' <summary>
@@ -88,7 +86,7 @@ Public Class PN_BotaoFlat
         Dim newBmp As New Bitmap(bmp, Me.Width - 2, Me.Height - 2)
         Me.Image = newBmp
         bmp.Dispose()
-        If Not IsNothing(vImagemAnterior) AndAlso vImagemAnterior IsNot vPN_ImageOn AndAlso vImagemAnterior IsNot vPN_ImageOff Then vImagemAnterior.Dispose()
+        LiberaImagem(vImagemAnterior)
     End Sub
 
     ''' <summary>
@@ -112,6 +110,14 @@ Public Class PN_BotaoFlat
         If (Me.Enabled) Then
             Me.Parent.SelectNextControl(Me, True, True, True, True)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Releases a picture the button no longer shows, unless it is PN_ImageOn or PN_ImageOff,
+    ''' which are only ever copied.
+    ''' </summary>
+    Private Sub LiberaImagem(vImagem As Image)
+        If Not IsNothing(vImagem) AndAlso vImagem IsNot vPN_ImageOn AndAlso vImagem IsNot vPN_ImageOff Then vImagem.Dispose()
     End Sub
 
     Private Sub InitializeComponent()
