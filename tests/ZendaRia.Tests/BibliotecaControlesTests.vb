@@ -1,8 +1,8 @@
 Imports System.Reflection
 
 ''' <summary>
-''' The window helpers of AFuncoes (job 10), FuncoesForm (job 14) and the controls PN_BotaoFlat,
-''' PN_Picture and PN_Tab (job 15), under Xvfb.
+''' The window helpers of AFuncoes, FuncoesForm and the controls PN_BotaoFlat, PN_Picture
+''' and PN_Tab, under Xvfb.
 ''' </summary>
 Public Class BibliotecaControlesTests
 

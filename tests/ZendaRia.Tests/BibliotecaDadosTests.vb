@@ -3,7 +3,7 @@ Imports System.Net.Sockets
 Imports System.Threading
 Imports MySql.Data.MySqlClient
 
-''' <summary>BancoDados on the local MariaDB (job 12) and Downloads (job 13).</summary>
+''' <summary>BancoDados on the local MariaDB and Downloads.</summary>
 Public Class BibliotecaDadosTests
 
     Const Pasta As String = "/VeltaTia/TesteBiblioteca/"

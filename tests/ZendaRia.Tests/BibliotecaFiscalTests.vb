@@ -3,7 +3,7 @@ Imports System.Security.Cryptography.X509Certificates
 Imports PdfSharp.Pdf
 Imports PdfSharp.Pdf.IO
 
-''' <summary>VeltaTia_Fiscal.Seguranca (job 16) and Af_PDF.PDF_Teste (job 17).</summary>
+''' <summary>VeltaTia_Fiscal.Seguranca and Af_PDF.PDF_Teste.</summary>
 Public Class BibliotecaFiscalTests
 
     Shared Function Bytes(hex As String) As Byte()

@@ -17,7 +17,7 @@ Friend Module Biblioteca
 
 End Module
 
-''' <summary>AFuncoes (job 10), Mascara and Validador_NumeroTelefone (job 11).</summary>
+''' <summary>AFuncoes, Mascara and Validador_NumeroTelefone.</summary>
 Public Class BibliotecaFuncoesTests
 
     Const Pasta As String = "/VeltaTia/TesteBiblioteca/"

@@ -1,7 +1,7 @@
 Imports ZendaRia.cFuncoes
 
 ''' <summary>
-''' The web-service clients nobody in the program calls (job 18), each run once against the
+''' The web-service clients nobody in the program calls, each run once against the
 ''' stand-ins of the maker's server (nfe.servidor.example) and of Invoicy.
 ''' </summary>
 Public Class BibliotecaServicosTests

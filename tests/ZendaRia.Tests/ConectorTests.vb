@@ -2,8 +2,8 @@ Imports System.Threading
 Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' The Conector's jobs (shared/PROJECT.md 1 to 9), each through ZendaRia.exe as the start command
-''' runs it, with the service stand-ins behind http_proxy.
+''' What the Conector does, each run through ZendaRia.exe as the start command runs it, with the
+''' service stand-ins behind http_proxy.
 ''' </summary>
 Public Class ConectorTests
 
