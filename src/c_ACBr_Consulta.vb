@@ -70,9 +70,7 @@ Public Class c_ACBr_Consulta
         varXmlDocument.LoadXml(_varXmlDoc)
         c_ExecutaWS.GeraLogWS("Leu XML Consulta")
 
-        Dim rootNode As Xml.XmlNode = varXmlDocument
-
-        Dim varChave As String = AFuncoes.XML_SelectNode(rootNode, "DocChaAcesso").InnerText
+        Dim varChave As String = AFuncoes.XML_SelectNode(varXmlDocument, "DocChaAcesso").InnerText
 
         ''-- loop para verificar se ha algum erro de comunicação
         For v_count = 1 To 3

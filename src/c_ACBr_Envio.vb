@@ -71,8 +71,6 @@ Public Class c_ACBr_Envio
         varXmlDocument.LoadXml(_varXmlDoc)
         c_ExecutaWS.GeraLogWS("Leu XML")
 
-        Dim rootNode As Xml.XmlNode = varXmlDocument
-
         ''-- loop para verificar se ha algum erro de comunicação
         For v_count = 1 To 3
 
@@ -90,7 +88,7 @@ Public Class c_ACBr_Envio
                 Dim varSoapResult As Xml.XmlNode
 
                 ' The whole loaded document node is sent, not a key read from it.
-                varSoapResult = servicoACBr.EnviaDocXMLPNACBr(rootNode)
+                varSoapResult = servicoACBr.EnviaDocXMLPNACBr(varXmlDocument)
 
                 ' Rebuilds the reply root as "<name>inner</name>", which drops its attributes. An
                 ' empty "retorno" reply becomes exactly "<retorno></retorno>".

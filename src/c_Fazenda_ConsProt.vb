@@ -138,9 +138,7 @@ Public Class c_Fazenda_ConsProt
             Using response As WebResponse = request.GetResponse()
                 Using rd As StreamReader = New StreamReader(response.GetResponseStream())
 
-                    Dim soapResult As String = rd.ReadToEnd()
-
-                    _varSoapRet = soapResult
+                    _varSoapRet = rd.ReadToEnd()
 
                 End Using
             End Using

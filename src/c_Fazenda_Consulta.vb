@@ -93,9 +93,7 @@ Public Class c_Fazenda_Consulta
                 ' VarSoapRet then holds the whole response envelope.
                 Using rd As StreamReader = New StreamReader(response.GetResponseStream())
 
-                    Dim soapResult As String = rd.ReadToEnd()
-
-                    _varSoapRet = soapResult
+                    _varSoapRet = rd.ReadToEnd()
 
                 End Using
             End Using

@@ -87,7 +87,7 @@ Public Class c_Migrate_Envio
             VarXmlDoc = VarXmlDoc.Replace("&gt;", ">")
 
             'Pega o hashgerado pela chave do cliente configurada + a requisição
-            Dim maskEmpCk As String = GeraHashMD5()
+            Dim ChaveHashMD5 As String = GeraHashMD5()
 
             VarXmlDoc = VarXmlDoc.Replace("(?ism)(?<=>)[^a-z|0-9]*(?=<)", "")
 
@@ -101,9 +101,9 @@ Public Class c_Migrate_Envio
 
 
             'Monta e configura o soap que vai ser enviado ao serviço
-            Dim maskEmpPK As String = "YOUR_EMP_PK"
+            Dim pk As String = "YOUR_EMP_PK"
 
-            EscreveSoap(maskEmpPK, maskEmpCk)
+            EscreveSoap(pk, ChaveHashMD5)
 
             If Not ExecutaWS(_varSoap) Then
                 'Retorna o erro 
@@ -202,8 +202,8 @@ Public Class c_Migrate_Envio
             Catch Ex As System.Net.WebException
                 ' If the exception carries no response, this throws inside the handler, and
                 ' the outer Catch records 999.
-                Dim respStream As HttpWebResponse = Ex.Response
-                Dim tr As StreamReader = New StreamReader(respStream.GetResponseStream())
+                Dim httpResponse As HttpWebResponse = Ex.Response
+                Dim tr As StreamReader = New StreamReader(httpResponse.GetResponseStream())
                 _varSoapRet = tr.ReadToEnd()
 
                 _varDescErro = "Falha na comunicação: " & VarSoapRet

@@ -239,13 +239,13 @@ Public Class c_Migrate_Inutilizacao
 
         ' Create a new instance of the MD5 object.
         Dim md5Hasher As MD5 = MD5.Create()
-        Dim strArq As String
+        Dim strChaveCliente As String
 
         ' Convert the input string to a byte array and compute the hash.
-        strArq = "YOUR_EMP_CK_KEY"
+        strChaveCliente = "YOUR_EMP_CK_KEY"
         ' Hashes the key prefix joined to the document as it is at this point, minified but not
-        ' yet entity-escaped. Here the prefix comes from strArq.
-        Dim data As Byte() = md5Hasher.ComputeHash(Encoding.UTF8.GetBytes(strArq & VarXmlDoc.Trim))
+        ' yet entity-escaped. Here the prefix comes from strChaveCliente.
+        Dim data As Byte() = md5Hasher.ComputeHash(Encoding.UTF8.GetBytes(strChaveCliente & VarXmlDoc.Trim))
 
         ' Create a new Stringbuilder to collect the bytes and create a string.
         Dim sBuilder As New StringBuilder()
