@@ -28,7 +28,6 @@ Partial Module AFuncoes
 	Public Function App_Path() As String
 		Dim varData As String = System.Reflection.Assembly.GetExecutingAssembly.Location
 		Dim varPath As String = System.IO.Path.GetDirectoryName(varData)
-		Dim varName As String = System.IO.Path.GetFileName(varData)
 
 		Return varPath
 	End Function
@@ -140,7 +139,7 @@ Partial Module AFuncoes
 	''' extra draws are discarded, depending on the current millisecond.
 	''' </summary>
 	Public Function Randomize(ByVal varINI As Long, varFIM As Long) As Long
-		Dim varLimite As Integer = Format(Date.Now.Millisecond, "000")
+		Dim varLimite As Integer = Date.Now.Millisecond
 		Dim rgn As New Random
 		Randomize = rgn.Next(varINI, varFIM)
 		For i = 0 To varLimite
@@ -204,8 +203,7 @@ Partial Module AFuncoes
 		If IsDate(Converte_Data) Then
 			' Months are taken as 30 days, so 12 gives ±360 days. The default of 9999 keeps the
 			' warning from firing for ordinary dates.
-			If CDate(Converte_Data) > CDate(Date.Now.AddDays(30 * Diferenca_Meses_Para_Aviso)) OrElse CDate(Converte_Data) < CDate(Date.Now.AddDays(-30 * Diferenca_Meses_Para_Aviso) _
-					) Then
+			If CDate(Converte_Data) > Date.Now.AddDays(30 * Diferenca_Meses_Para_Aviso) OrElse CDate(Converte_Data) < Date.Now.AddDays(-30 * Diferenca_Meses_Para_Aviso) Then
 				' The prompt repeats until the user answers Yes. The date is returned either way.
 				Do
 					varResposta = MsgBox("A data " & Converte_Data & " parece muito distante, verifique-a." & vbNewLine & "Confirma a leitura deste aviso ?" _
@@ -263,7 +261,7 @@ Partial Module AFuncoes
 	''' upper-cased text unchanged.
 	''' </summary>
 	Public Function PNFormataSubGrupo(varTXT As String)
-		Dim varResp, varPta As Object
+		Dim varResp As Object
 
 		varTXT = UCase(varTXT)
 		varTXT = Replace(varTXT, ",", ".")
@@ -274,7 +272,7 @@ Partial Module AFuncoes
 			Do While InStr(varTXT, ".") And Len(varTXT) > 1
 				If varResp = "" Then
 					If IsNumeric(Mid(varTXT, 1, InStr(varTXT, ".") - 1)) Then
-						varResp = Format(CDbl(Mid(varTXT, 1, InStr(varTXT, ".") - 1)) * 1, "000") & "."
+						varResp = Format(CDbl(Mid(varTXT, 1, InStr(varTXT, ".") - 1)), "000") & "."
 					Else
 						varResp = varTXT
 						Return varResp
@@ -283,9 +281,9 @@ Partial Module AFuncoes
 					' Segments after the first are cut to their first two characters, so "1.234.5"
 					' becomes "001.23.05".
 					If InStr(varTXT, ".") > 2 Then
-						varResp = varResp & Format(CDbl(Mid(varTXT, 1, 2)) * 1, "00") & "."
+						varResp = varResp & Format(CDbl(Mid(varTXT, 1, 2)), "00") & "."
 					Else
-						varResp = varResp & Format(CDbl(Mid(varTXT, 1, InStr(varTXT, ".") - 1)) * 1, "00") & "."
+						varResp = varResp & Format(CDbl(Mid(varTXT, 1, InStr(varTXT, ".") - 1)), "00") & "."
 					End If
 				End If
 
@@ -294,7 +292,7 @@ Partial Module AFuncoes
 			Loop
 
 			If IsNumeric(varTXT) Then
-				varResp = varResp & Format(CDbl(varTXT) * 1, "00")
+				varResp = varResp & Format(CDbl(varTXT), "00")
 			Else
 				varResp = varResp & varTXT
 			End If
@@ -305,7 +303,7 @@ Partial Module AFuncoes
 
 		Else
 			If IsNumeric(varTXT) Then
-				varResp = Format(CDbl(varTXT) * 1, "000")
+				varResp = Format(CDbl(varTXT), "000")
 			Else
 				varResp = varTXT
 			End If
@@ -433,8 +431,7 @@ Partial Module AFuncoes
 
 		Dim i As Integer
 		Dim tot As Integer
-		Dim dig10 As Integer
-		Dim dig11 As Integer
+		Dim digito As Integer
 
 		CPF = Somente_Numero(CPF)
 		If CPF.Length < 11 Then Return False
@@ -448,12 +445,12 @@ Partial Module AFuncoes
 				tot = tot + Val(CPF.Substring(i2, 1)) * (10 + i - i2)
 			Next i2
 
-			dig10 = 11 - (tot - Int(tot / 11) * 11)
+			digito = 11 - (tot - Int(tot / 11) * 11)
 
 			' A result of 10 or 11 (remainder 1 or 0) maps to check digit 0.
-			If dig10 = 10 Or dig10 = 11 Then dig10 = 0
+			If digito = 10 Or digito = 11 Then digito = 0
 
-			If dig10 <> Val(CPF.Substring(9 + i, 1)) Then Return False
+			If digito <> Val(CPF.Substring(9 + i, 1)) Then Return False
 
 		Next i
 		Return True
@@ -523,31 +520,25 @@ Partial Module AFuncoes
 			varTelefone = Microsoft.VisualBasic.Right(varTelefone, 11)
 		End If
 
-		Dim varTel As String
 		If varTelefone.Length = 8 Then
-			varTel = Mid(varTelefone, 1, 4) & "-" & Mid(varTelefone, 5, 4)
-			Return varTel
+			Return Mid(varTelefone, 1, 4) & "-" & Mid(varTelefone, 5, 4)
 		End If
 		If varTelefone.Length = 9 Then
-			varTel = Mid(varTelefone, 1, 1) & "." & Mid(varTelefone, 2, 4) & "-" & Mid(varTelefone, 6, 4)
-			Return varTel
+			Return Mid(varTelefone, 1, 1) & "." & Mid(varTelefone, 2, 4) & "-" & Mid(varTelefone, 6, 4)
 		End If
 		If varTelefone.Length = 10 Then
-			varTel = "(" & Mid(varTelefone, 1, 2) & ") " & Mid(varTelefone, 3, 4) & "-" & Mid(varTelefone, 7, 4)
-			Return varTel
+			Return "(" & Mid(varTelefone, 1, 2) & ") " & Mid(varTelefone, 3, 4) & "-" & Mid(varTelefone, 7, 4)
 		End If
 
 		If varTelefone.Length = 11 Then
-			varTel = "(" & Mid(varTelefone, 1, 2) & ") " & Mid(varTelefone, 3, 1) & "." & Mid(varTelefone, 4, 4) & "-" & Mid(varTelefone, 8, 4)
-			Return varTel
+			Return "(" & Mid(varTelefone, 1, 2) & ") " & Mid(varTelefone, 3, 1) & "." & Mid(varTelefone, 4, 4) & "-" & Mid(varTelefone, 8, 4)
 		End If
 
 	End Function
 
 	Public Function FormataCPFCNPJ(varCPFCNPJ As String, Optional varTipoPV As String = ".") As String
-		Dim varResp As String = ""
 		varCPFCNPJ = Somente_Numero(varCPFCNPJ)
-		If varCPFCNPJ = "" Then Return varResp
+		If varCPFCNPJ = "" Then Return ""
 
 		' Exactly 11 digits get the CPF mask. Any other length goes through the CNPJ mask, and
 		' varTipoPV can replace the dots, for example with "".
@@ -561,9 +552,7 @@ Partial Module AFuncoes
 					 "/" & Mid(varCPFCNPJ, 9, 4) & "-" & Mid(varCPFCNPJ, 13, 2)
 		End If
 
-		varResp = varCPFCNPJ
-
-		Return varResp
+		Return varCPFCNPJ
 
 	End Function
 
@@ -596,7 +585,6 @@ Partial Module AFuncoes
 	End Function
 
 	Public Function Find_Row(ByRef varGrid As DataGridView, varColuna As String, varValor As String, Optional varAcrescentaFim As Boolean = False)
-		Dim I As Integer
 		Find_Row = -1
 		For Each r As DataGridViewRow In varGrid.Rows
 			If Not IsNothing(r.Cells(varColuna).Value) AndAlso r.Cells(varColuna).Value.ToString.Equals(varValor) Then
@@ -621,7 +609,7 @@ Partial Module AFuncoes
 
 	End Function
 	Public Function FormataEnterObservacao(ByVal varTexto As String, ByVal varLength As Integer, Optional ByVal varTamanhoFonte As Integer = 10, Optional ByVal varNomeFonte As String = "Calibri") As String
-		Dim varResposta, varAuxWord As String
+		Dim varResposta As String
 		Dim parte() As String = Split(varTexto, " ")
 		Dim tb As New System.Windows.Forms.TextBox
 		tb.Font = New Font(varNomeFonte, varTamanhoFonte)
@@ -644,12 +632,10 @@ Partial Module AFuncoes
 	End Function
 
 	Public Function Verifica_Email(varEmail As String) As Boolean
-		Dim varNovoTexto As Boolean
-
 		If varEmail = "" Then Return False
 		' Every semicolon-separated entry must pass, so a trailing ";" makes the whole list fail.
-		Dim strHostNames As String() = varEmail.Split(New Char() {";"c})
-		For Each varem As String In strHostNames
+		Dim varEmails As String() = varEmail.Split(New Char() {";"c})
+		For Each varem As String In varEmails
 			If Not EmailAddressCheck(varem.Trim) Then Return False
 		Next
 

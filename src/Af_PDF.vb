@@ -45,7 +45,6 @@ Public Module Af_PDF
         ' installed; WinAnsi limits the text to Windows-1252 characters.
         Dim font As XFont = New XFont("Arial", 16, XFontStyleEx.Regular, options)
 
-        Dim width As Integer = 200
         'altera a cor do contorno
         xpen = New XPen(XColors.Red, 0.1)
 

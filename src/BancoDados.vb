@@ -79,14 +79,12 @@ Module BancoDados
         varBanco = PNet_ConfigINI("Gestor", "BDCliente", "veltatia", "", False)
         varStr = String.Format("server={0};user id={1}; password={2}; database=" & varBanco & "; pooling=false; Connect Timeout=" & varTimeOut & "; ", varServidor, System.Configuration.ConfigurationManager.AppSettings("BDUsuario"), System.Configuration.ConfigurationManager.AppSettings("BDSenha"))
         'Conexão com banco dados servidor
-        Dim varTimeOut2 As Integer
         Dim varHoraServidor As String
         Try
             ' The new object replaces ADOCom, so any code holding the earlier reference keeps the
             ' closed connection.
             ADOCom = New MySql.Data.MySqlClient.MySqlConnection(varStr)
             ADOCom.Open()
-            varTimeOut2 = ADOCom.ConnectionTimeout
             ' A clock mismatch only warns and the connection stays open. Passing True makes the
             ' check open the Windows date/time panel.
             If (Not Confere_Hora_Servidor(varHoraServidor, True)) Then
@@ -128,11 +126,11 @@ Module BancoDados
         Else
             varTerm = "*"
         End If
-        Dim varCampCnPj As String = " and CodigoLoja = @CodigoLoja "
+        Dim varCampLoja As String = " and CodigoLoja = @CodigoLoja "
 
         '1 - verifica se existe a configuração buscada, se não criar com o valor a insert
         Dim varComandoSql2 As String = "SELECT * FROM configpn Where N_Terminal = @N_Terminal" _
-        & " and Codigo = @Codigo " & varCampCnPj
+        & " and Codigo = @Codigo " & varCampLoja
 
         Dim ADOTAB2 = New MySql.Data.MySqlClient.MySqlDataAdapter(varComandoSql2, ADOCom)
         ADOTAB2.SelectCommand.Parameters.AddWithValue("@N_Terminal", varTerm)

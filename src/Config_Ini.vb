@@ -20,7 +20,7 @@ Public Class Config_Ini
         ' At most 254 characters come back, since one of the 255 slots holds the terminating null.
         Dim RetVal As New StringBuilder(255)
         ' A missing section or key returns the empty default, the same as a blank value.
-        Dim x As Integer = GetPrivateProfileString(section, key, "", RetVal, 255, Path)
+        GetPrivateProfileString(section, key, "", RetVal, 255, Path)
         Return RetVal.ToString
     End Function
 

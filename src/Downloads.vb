@@ -1,6 +1,5 @@
 Imports System.Net
 Imports ZendaRia.AFuncoes
-Imports ZendaRia.Comunicacao
 Imports System.IO
 Imports ZendaRia.wsBH
 Imports System.Drawing.Printing
@@ -24,7 +23,7 @@ Module Downloads
         Web_Down = False
         varArquivo = varArquivoDestino
         ' Strips the folders, leaving only the file name. Mid keeps at most 100 characters.
-        Do While InStr(varArquivo, "\") <> Nothing
+        Do While InStr(varArquivo, "\") <> 0
             varArquivo = Mid(varArquivo, InStr(varArquivo, "\") + 1, 100)
         Loop
         httpClient = New WebClient
@@ -74,9 +73,8 @@ Module Downloads
                 Application.DoEvents()
             Loop
             Dim flinfo As New IO.FileInfo(varArquivoDestino)
-            Dim varLen As Long = flinfo.Length
             ' An empty file counts as a failed download.
-            If varLen = 0 Then 'arquivo de 0
+            If flinfo.Length = 0 Then 'arquivo de 0
                 varDownCompleto = False
                 varArquivo = ""
                 For I As Integer = 1 To 5
@@ -94,7 +92,7 @@ Module Downloads
         End If
         Web_Down = varDownCompleto
     End Function
-    Private Sub dpc(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs) Handles httpClient.DownloadProgressChanged
+    Private Sub httpClient_DownloadProgressChanged(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs) Handles httpClient.DownloadProgressChanged
         'Visualiza o download do arquivo
         varBaixando = True
         varStatusDown = "Baixando arquivo " & varArquivo & " ... " & e.ProgressPercentage & "%"

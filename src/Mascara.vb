@@ -194,7 +194,7 @@ Imports System.Text.RegularExpressions
         ' The slash is not removed, so the formatted 11.222.333/0001-81 fails the length check.
         ' Non-digits throw in Integer.Parse.
         CNPJ = CNPJ.Replace(".", "").Replace("-", "")
-        Dim Mult, Soma, Digito, i, nDigResult As Integer
+        Dim Mult, Soma, Digito, i, resto As Integer
         Dim Multiplicador As String, Numi As Char
         If CNPJ.Length <> 14 Then
             Return False
@@ -210,8 +210,8 @@ Imports System.Text.RegularExpressions
             Soma = Soma + (Integer.Parse(Numi) * Mult)
         Next
 
-        nDigResult = ((Soma Mod 11))
-        If (nDigResult < 2) Then Digito = 0 Else Digito = (11 - nDigResult)
+        resto = ((Soma Mod 11))
+        If (resto < 2) Then Digito = 0 Else Digito = (11 - resto)
 
         If Not (CNPJ.Chars(12) = CStr(Digito)) Then Return False
 
@@ -225,8 +225,8 @@ Imports System.Text.RegularExpressions
             Soma = Soma + (Integer.Parse(Numi) * Mult)
         Next
 
-        nDigResult = ((Soma Mod 11))
-        If (nDigResult < 2) Then Digito = 0 Else Digito = 11 - nDigResult
+        resto = ((Soma Mod 11))
+        If (resto < 2) Then Digito = 0 Else Digito = 11 - resto
 
         If Not (CNPJ.Chars(13) = CStr(Digito)) Then Return False
 

@@ -71,9 +71,9 @@ Imports System.Security.Cryptography.X509Certificates
                 ' Signed with the certificate's private key (PKCS#1 v1.5 over SHA-256), so only its
                 ' holder can produce it, anyone with the certificate can check it, and the text may
                 ' be of any length.
-                Dim RSACrypto As Byte() = pr_Certificado_Pra_Criptografia.SignData(data, System.Security.Cryptography.HashAlgorithmName.SHA256, System.Security.Cryptography.RSASignaturePadding.Pkcs1)
+                Dim Assinatura As Byte() = pr_Chave_Pra_Assinatura.SignData(data, System.Security.Cryptography.HashAlgorithmName.SHA256, System.Security.Cryptography.RSASignaturePadding.Pkcs1)
 
-                Return Convert_Array_String(RSACrypto)
+                Return Convert_Array_String(Assinatura)
             End If
         End Function
         ''' <summary>
@@ -87,7 +87,7 @@ Imports System.Security.Cryptography.X509Certificates
             Next
             Return Texto_Convertido
         End Function
-        Private pr_Certificado_Pra_Criptografia As System.Security.Cryptography.RSA
+        Private pr_Chave_Pra_Assinatura As System.Security.Cryptography.RSA
         Private pr_Certificado_X509_Pessoal As System.Security.Cryptography.X509Certificates.X509Certificate2
         Private Function pr_LeCertificado(ByVal Alias_Certif_Pessoal As String) As Boolean
             ' A Nothing alias throws here, while an empty alias returns False.
@@ -106,7 +106,7 @@ Imports System.Security.Cryptography.X509Certificates
                     pr_Certificado_X509_Pessoal = certCollection(0)
                     ' Inicializar com os dados do Certificado
                     ' The certificate's private key, which signs; Nothing when the certificate has none.
-                    pr_Certificado_Pra_Criptografia = pr_Certificado_X509_Pessoal.GetRSAPrivateKey()
+                    pr_Chave_Pra_Assinatura = pr_Certificado_X509_Pessoal.GetRSAPrivateKey()
                     store.Close()
                     Return True
                 Else

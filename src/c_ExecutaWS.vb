@@ -3,7 +3,7 @@ Imports System.Xml
 Imports ZendaRia.cFuncoes
 Imports System.Xml.Schema
 Imports System.Xml.Linq
-Imports AFuncoes
+Imports ZendaRia.AFuncoes
 
 ''' <summary>
 ''' Folder-driven connector. It takes XML files from Entrada, validates them, runs the command or
@@ -1119,7 +1119,7 @@ Public Class c_ExecutaWS
         varCorpoEmail = varCorpoEmail.Replace("[Emitente]", vEmitente).
                                         Replace("[DataEmissao]", cFormat.Data(vDataEmissao))
 
-        varCorpoEmail = varCorpoEmail.Replace("[Valor]", cFormat.Moeda(vVlrTotal, "", -1)).
+        varCorpoEmail = varCorpoEmail.Replace("[Valor]", cFormat.Moeda(vVlrTotal, "", TriState.True)).
                                         Replace("[Numero]", vNumNota)
 
         varCorpoEmail = varCorpoEmail.Replace("[LinkDFeView]", String.Format("https://xml-service.example/dfeview?Chave={0}&Senha={1}", vChave, vSenha))
