@@ -55,8 +55,8 @@ Module FuncoesForm
                 Limpa_Form_Grp(wGrp)
             End If
             If TypeOf (varForm.Controls(i)) Is Panel Then
-                Dim wGrp As Panel = varForm.Controls(i)
-                Limpa_Form_Pnl(wGrp)
+                Dim wPnl As Panel = varForm.Controls(i)
+                Limpa_Form_Pnl(wPnl)
             End If
         Next i
     End Sub
@@ -65,12 +65,11 @@ Module FuncoesForm
     ''' the other Limpa_ routines.
     ''' </summary>
     Private Sub Limpa_Form_Tab(ByRef varTab As TabControl)
-        Dim varSender As String = varTab.Name
-        Dim z As System.Windows.Forms.TabControl.ControlCollection = varTab.Controls
-        For Each e As System.Windows.Forms.Control In z
+        Dim wContainer As System.Windows.Forms.TabControl.ControlCollection = varTab.Controls
+        For Each varTabPage As System.Windows.Forms.Control In wContainer
             ' Only the direct children of each page are checked here; deeper controls are reached
             ' through the recursive calls below.
-            For Each c In e.Controls
+            For Each c In varTabPage.Controls
                 If TypeOf (c) Is TextBox Then
                     c.Text = ""
                 End If
@@ -178,10 +177,10 @@ Module FuncoesForm
     ''' Clears the children of a panel. Panel subclasses such as FlowLayoutPanel are walked here
     ''' too.
     ''' </summary>
-    Private Sub Limpa_Form_Pnl(ByRef varGrp As Panel)
+    Private Sub Limpa_Form_Pnl(ByRef varPanel As Panel)
         ' The title and footer bars are skipped together with everything nested in them.
-        If varGrp.Name = "barTitulo" Or varGrp.Name = "barRodape" Then Exit Sub
-        Dim wContainer As Control.ControlCollection = varGrp.Controls
+        If varPanel.Name = "barTitulo" Or varPanel.Name = "barRodape" Then Exit Sub
+        Dim wContainer As Control.ControlCollection = varPanel.Controls
 
         For Each c As Control In wContainer
 
@@ -218,10 +217,10 @@ Module FuncoesForm
                 c = varTab
             End If
             If TypeOf (c) Is GroupBox Then
-                Dim varGrp2 As GroupBox
-                varGrp2 = c
-                Limpa_Form_Grp(varGrp2)
-                c = varGrp2
+                Dim varGrp As GroupBox
+                varGrp = c
+                Limpa_Form_Grp(varGrp)
+                c = varGrp
             End If
             If TypeOf (c) Is Panel Then
                 Dim varPnl As Panel
@@ -367,7 +366,7 @@ Module FuncoesForm
                     wGrid.DefaultCellStyle.BackColor = Color.FromArgb((varCMenur + 750) / 4, (varCMenug + 750) / 4, (varCMenub + 750) / 4)
                 End If
                 If TypeOf (varForm.Controls(i)) Is PN_BotaoFlat Then
-                    Dim varbot As New PN_BotaoFlat
+                    Dim varbot As PN_BotaoFlat
                     varbot = varForm.Controls(i)
                     ' Bordered flat buttons get the menu colour as their face and the window
                     ' colour on hover. Borderless ones only change their text colour, and only
@@ -473,7 +472,7 @@ Module FuncoesForm
                     If c.BackColor = Color.Transparent Then
                         c.ForeColor = Color.FromArgb(varCSBr, varCSBg, varCSBb)
                     End If
-                    If LSet(c.Name, 1) = "l" And c.Name.ToString <> "lblTitulo" Then
+                    If LSet(c.Name, 1) = "l" And c.Name <> "lblTitulo" Then
                         c.BackColor = Color.FromArgb(varCMenur, varCMenug, varCMenub)
                     End If
                 End If
@@ -497,7 +496,7 @@ Module FuncoesForm
                     wChk.FlatAppearance.MouseOverBackColor = varForm.BackColor
                 End If
                 If TypeOf (c) Is PN_BotaoFlat Then
-                    Dim varbot As New PN_BotaoFlat
+                    Dim varbot As PN_BotaoFlat
                     varbot = c
                     If varbot.FlatAppearance.BorderSize > 0 Then
                         ' Inside containers, bordered buttons only get a hover colour, and their
@@ -606,7 +605,7 @@ Module FuncoesForm
                     If c.BackColor = Color.Transparent Then
                         c.ForeColor = Color.FromArgb(varCSBr, varCSBg, varCSBb)
                     End If
-                    If LSet(c.Name, 1) = "l" And c.Name.ToString <> "lblTitulo" Then
+                    If LSet(c.Name, 1) = "l" And c.Name <> "lblTitulo" Then
                         c.BackColor = Color.FromArgb(varCMenur, varCMenug, varCMenub)
                     End If
                 End If
@@ -630,7 +629,7 @@ Module FuncoesForm
                     wChk.FlatAppearance.MouseOverBackColor = varForm.BackColor
                 End If
                 If TypeOf (c) Is PN_BotaoFlat Then
-                    Dim varbot As New PN_BotaoFlat
+                    Dim varbot As PN_BotaoFlat
                     varbot = c
                     If varbot.FlatAppearance.BorderSize > 0 Then
                         varbot.FlatAppearance.MouseOverBackColor = Color.FromArgb(varCMenur, varCMenug, varCMenub)
@@ -668,7 +667,7 @@ Module FuncoesForm
     ''' Walks the pages of a tab control. Each page gets the window background before its controls
     ''' are coloured with the Skin_FormP rules.
     ''' </summary>
-    Private Sub Skin_FormTab(ByRef varForm As Form, ByVal varPosicao As Integer, ByRef varTab2 As TabControl)
+    Private Sub Skin_FormTab(ByRef varForm As Form, ByVal varPosicao As Integer, ByRef varTab As TabControl)
         Try
             Dim varSkin As Bitmap        ' varSkin.XX Tela
 
@@ -729,14 +728,14 @@ Module FuncoesForm
 
             ' TabControl.Controls holds the tab pages, so the inner loop reaches the controls
             ' placed on each page.
-            For Each varTabPage In varTab2.Controls
+            For Each varTabPage In varTab.Controls
                 varTabPage.BackColor = varForm.BackColor
                 For Each c In varTabPage.Controls
                     If TypeOf (c) Is Label Then
                         If c.BackColor = Color.Transparent Then
                             c.ForeColor = Color.FromArgb(varCSBr, varCSBg, varCSBb)
                         End If
-                        If LSet(c.Name, 1) = "l" And c.Name.ToString <> "lblTitulo" Then
+                        If LSet(c.Name, 1) = "l" And c.Name <> "lblTitulo" Then
                             c.BackColor = Color.FromArgb(varCMenur, varCMenug, varCMenub)
                         End If
                     End If
@@ -760,7 +759,7 @@ Module FuncoesForm
                         wChk.FlatAppearance.MouseOverBackColor = varForm.BackColor
                     End If
                     If TypeOf (c) Is PN_BotaoFlat Then
-                        Dim varbot As New PN_BotaoFlat
+                        Dim varbot As PN_BotaoFlat
                         varbot = c
                         If varbot.FlatAppearance.BorderSize > 0 Then
                             varbot.FlatAppearance.MouseOverBackColor = Color.FromArgb(varCMenur, varCMenug, varCMenub)
@@ -768,7 +767,7 @@ Module FuncoesForm
                             If varbot.BackColor = Color.Transparent Then
                                 ' The text colour comes from the tab control's own BackColor, not
                                 ' from the page that was just recoloured.
-                                varbot.ForeColor = varTab2.BackColor
+                                varbot.ForeColor = varTab.BackColor
                             End If
                         End If
                     End If

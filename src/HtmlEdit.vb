@@ -3,7 +3,7 @@ Public Class HtmlEdit
         Get
             ' Until the browser holds a document with a body, the getter returns an empty string
             ' instead of failing.
-            If (Not (WebBrowser1.Document) Is Nothing) AndAlso (Not (WebBrowser1.Document.Body) Is Nothing) Then
+            If WebBrowser1.Document IsNot Nothing AndAlso WebBrowser1.Document.Body IsNot Nothing Then
                 Return WebBrowser1.DocumentText
             Else
                 Return String.Empty

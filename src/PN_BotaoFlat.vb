@@ -39,10 +39,10 @@ Public Class PN_BotaoFlat
             If (Me.FlatAppearance.BorderSize = 0) Then
 
                 Dim oBitMap As New Bitmap(oBitMaptemp, Me.Size.Width - 2, Me.Size.Height - 2)
-                Me.Image = DirectCast(oBitMap, Image)
+                Me.Image = oBitMap
             Else
                 Dim oBitMap As New Bitmap(oBitMaptemp, Me.Image.Size.Width, Me.Image.Size.Height)
-                Me.Image = DirectCast(oBitMap, Image)
+                Me.Image = oBitMap
             End If
             oBitMaptemp.Dispose()
             LiberaImagem(vImagemAnterior)
@@ -58,10 +58,10 @@ Public Class PN_BotaoFlat
             Dim vImagemAnterior As Image = Me.Image
             If (Me.FlatAppearance.BorderSize = 0) Then
                 Dim oBitMap As New Bitmap(oBitMaptemp, Me.Size.Width - 2, Me.Size.Height - 2)
-                Me.Image = DirectCast(oBitMap, Image)
+                Me.Image = oBitMap
             Else
                 Dim oBitMap As New Bitmap(oBitMaptemp, Me.Image.Size.Width, Me.Image.Size.Height)
-                Me.Image = DirectCast(oBitMap, Image)
+                Me.Image = oBitMap
             End If
             oBitMaptemp.Dispose()
             LiberaImagem(vImagemAnterior)

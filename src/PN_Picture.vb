@@ -175,8 +175,7 @@ Public Class PN_Picture
         MyBase.OnGotFocus(e)
 
         If Me.Enabled Then
-            Dim parent As Control = Me.Parent
-            parent.SelectNextControl(Me, True, True, True, True)
+            Me.Parent.SelectNextControl(Me, True, True, True, True)
         End If
 
     End Sub
@@ -185,7 +184,6 @@ Public Class PN_Picture
     End Sub
 
     Private Sub PN_Picture_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
-        Dim tmpText As String = PN_Text
         Dim tFont As New Font("Comfortaa", 9, FontStyle.Bold, GraphicsUnit.Point)
         ' The caption box is 3 pixels shorter than the control. For example, 100x40 gives 100x37,
         ' so a bottom-aligned caption sits 3 pixels above the edge.
@@ -193,7 +191,7 @@ Public Class PN_Picture
         Dim flagsCell As TextFormatFlags = TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.WordBreak
         ' Only BottomCenter changes the layout. Every other alignment is drawn centered.
         If PN_TextAlign = ContentAlignment.BottomCenter Then flagsCell = TextFormatFlags.Bottom Or TextFormatFlags.HorizontalCenter Or TextFormatFlags.WordBreak
-        TextRenderer.DrawText(e.Graphics, tmpText, tFont, cell, PN_TextColor, flagsCell)
+        TextRenderer.DrawText(e.Graphics, PN_Text, tFont, cell, PN_TextColor, flagsCell)
         tFont.Dispose()
         ' The picture is synced to the state only on the first paint. Later changes come from the
         ' property and mouse events. Disabled takes priority over checked.
