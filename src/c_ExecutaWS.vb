@@ -987,7 +987,7 @@ Public Class c_ExecutaWS
             Exit Do
         Loop
 
-        GeraLogWS("Erro: " & e.Message.ToString & vbCrLf)
+        GeraLogWS("Erro: " & e.Message & vbCrLf)
 
     End Sub
 
