@@ -45,7 +45,7 @@ Public Class BibliotecaFiscalTests
         Directory.CreateDirectory(pasta)
         ' Mono reads a PKCS#8 key at the size its private exponent gives, so a key with that or a CRT
         ' number a byte short (about one in twenty) loses its private part there: such a key is made again.
-        Sh("until openssl req -x509 -newkey rsa:2048 -nodes -days 2 -subj '/CN=" & nome & "' -keyout c.key -out c.crt 2>/dev/null && " &
+        Sh("until openssl req -x509 -newkey rsa:2048 -nodes -days 2 -subj '/CN=" & nome & "' -keyout c.key -out c.crt 2>/dev/null || exit 1; " &
            "openssl rsa -in c.key -noout -text | awk '/^[a-zA-Z]/{n++} /^ /{gsub(/[ :]/,x);v[n]=v[n] $0} " &
            "END{for(k in v){sub(/^00/,x,v[k]);l=length(v[k]);if(l!=512&&l!=256)exit 1}}'; do :; done && " &
            "openssl pkcs12 -export -inkey c.key -in c.crt -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1 -passout pass:teste -out c.pfx", pasta)
